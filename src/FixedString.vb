@@ -1,0 +1,28 @@
+Friend Class FixedString
+
+    Private mTamanho As Short
+    Private texto As String
+
+    Public Sub New(ByVal Tamanho As Short)
+        mTamanho = Tamanho
+        texto = ""
+        texto = texto.PadRight(mTamanho)
+    End Sub
+
+    Public Property Value() As String
+        Get
+            Return texto
+        End Get
+        Set(ByVal value As String)
+            Dim TamTexto As Short = mTamanho
+            If (value.Length > TamTexto) Then
+                texto = value.Substring(0, mTamanho)
+            Else
+                texto = value.PadRight(mTamanho)
+            End If
+
+        End Set
+    End Property
+
+
+End Class
