@@ -36,6 +36,7 @@ Module A_Main
     Public sDescrAfast2 As String = ""
 
     Public sCaminho As String = ""
+    Public oCfgMgr As CRCfgMgr80.CRGerenciadorConfiguracao = New CRCfgMgr80.CRGerenciadorConfiguracao
     Public oCfgCnx As CRCfgMgr80.CRCfgConexao = New CRCfgMgr80.CRCfgConexao
     Public oRegMgr As CRCfgMgr80.CRRegConexaoMgr = New CRCfgMgr80.CRRegConexaoMgr
     Public mRegs As Collection = New Collection

@@ -607,8 +607,8 @@ Trata_Erro:
         ' active. I_ProcGeracaoAtivo is reset to 0 first.
         If I_TempoMaxInatividade > 0 Or I_RestricaoHorario = 1 Then
             I_ProcGeracaoAtivo = 0
-            CR77LibView.FMDI.Timer1.Interval = 1000
-            CR77LibView.FMDI.Timer1.Enabled = True
+            CObj(CR77LibView.FMDI).Timer1.Interval = 1000
+            CObj(CR77LibView.FMDI).Timer1.Enabled = True
         End If
         ' Entry is logged under company "000", only after all checks have passed.
         oAudit.CR_aCodEmpresa = "000"

@@ -245,7 +245,7 @@ Partial Module CR77Lib
 
             oReport.SetFormula("NomEmpr= '" & HSIS.NomeEmpresa & "'", 1)
 
-            oReport.ReportFileName = CR_f76MontaNomeExterno(cNomeForm, False)
+            oReport.ReportFileName = CR_f76MontaNomeExterno(cNomeForm, False, 0)
 
             If Not oReport.Action(1) Then
                 nCodErro = oErr.CR_ExibeErros(oReport.CodErro, oReport.MsgErro, 16, "Impressão")

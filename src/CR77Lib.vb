@@ -105,14 +105,7 @@ Partial Module CR77Lib
     Public I_dDtVigTbFaixas As String = ""
     Public I_sCodTbFaixas As String = ""
 
-    Public PF As TD_ParamFerias
-    Public HPF As TD_ParamFerias
-    Public PP As TD_ParamPessoa
-    Public SP As TD_Situacao
-    Public PR As TD_ParamResc
-    Public HPA As TD_HistAqs
     Public vT As TD_ValeTransp
-    Public RF As TD_ChRubFixa
     Public I_fContinua As Boolean
     ''' <summary>
     ''' The upper bound is 32, so the array has 33 elements, indexed 0 to 32.

@@ -8,6 +8,7 @@ Imports VBLibrary
 Module CR77LibLogin
 
  Public HSIS As TD_HUMANUS
+ Public ZENTATRA As TD_HUMANUS
  Public oLogin As New CRLgnMgr80.CRGerenciadorLogin
  Public oConexaoAtiva As CRCnxMgr80.TD_ConexaoAtiva 'Ini 64-Bits
  'Alteraçoes para a reutilização da conexão e login na importação 

@@ -34,12 +34,10 @@ Module CRObsoletas
     Public I_sPtrDlg As String = ""
     Public I_fTpDlg As Short
     Public I_iRITipo As Short
-    Public I_HS As TD_RegHistSal
 
     '//////////////////////////////////////////////////////////////////////
     'OBJETOS CRStrutura
     '//////////////////////////////////////////////////////////////////////
-    Public QL As TD_QdroLotacao
     '--------------------------------------------------------------------------------------
     'RICHTEXTLIB VARIABLES ADICIONADAS
     '--------------------------------------------------------------------------------------
@@ -47,7 +45,6 @@ Module CRObsoletas
     Public RL_iNroColunas As Short
     Public RL_iLinAtual As Short
 
-    Public CPes As TD_CadPesStatus
 
     Public P_sParEmp500 As String = ""
     Public P_tbsParGbl4 As Short

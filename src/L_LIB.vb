@@ -11,6 +11,14 @@ Imports VBLibrary.VB6Support
 Module L_LIB
 
     ''' <summary>
+    ''' Reach of the occurrences (o77RegParametro.TipoAbragOcor): enLotDP spreads them by lotação
+    ''' through CPA_LOTACAO.depara, as sGeraTabDetalhe does for the value 2.
+    ''' </summary>
+    Public Enum enTipoAbragOcor As Short
+        enLotDP = 2
+    End Enum
+
+    ''' <summary>
     ''' sGeraTabDetalhe reads TipoAbragOcor from this record, and CR_f77GetParamPontoSind overwrites
     ''' some of its fields. It must therefore be loaded before either of them runs.
     ''' </summary>

@@ -125,7 +125,9 @@ Friend Class MDICustom
         Me.Caption = "*" & sTitulo
 
         'Pega o handle da janela Parent do MDI
+        On Error Resume Next
 73:     hwnd = FindWindow(vbNullString, sTitulo)
+        On Error GoTo ErrorHandler
 
 76:     HSIS.CustomID = oModObj.CR_fGetParamGlobal(6)
 

@@ -68,8 +68,7 @@ Partial Class f77Importacao
     Public Function sUTF8ToUni(ByRef bySrc() As Byte) As String
         ' The buffer is sized to the byte count. That is enough because UTF-8 never yields more
         ' UTF-16 code units than bytes (a 4-byte sequence gives 2 units). The result is then cut
-        ' to the count that MultiByteToWideChar returns. On any error the function returns without
-        ' raising.
+        ' to the count of characters decoded. On any error the function returns without raising.
         On Error GoTo L1
 10:
 100:    Dim ilenr As Integer
@@ -80,7 +79,7 @@ Partial Class f77Importacao
         ilenb = UBound6(bySrc, 1) - LBound6(bySrc, 1) + 1
 105:    ilenr = ilenb
 110:    sUTF8ToUni = String6(ilenr, ChrW(0))
-115:    nResult = MultiByteToWideChar(CP_UTF8, 0, VarPtr6(bySrc(LBound6(bySrc, 1))), ilenb, StrPtr6(sUTF8ToUni), ilenr)
+115:    sUTF8ToUni = System.Text.Encoding.UTF8.GetString(bySrc, LBound6(bySrc, 1), ilenb) : nResult = Len(sUTF8ToUni)
 120:    sUTF8ToUni = Strings.Left(sUTF8ToUni, nResult)
 L0:     Exit Function
 L1:
@@ -969,7 +968,7 @@ trataErro:
             Me.lstEquipamentos.Selected(index) = False
         Next
     End Sub
-    Private Sub CRTBAR1_Clicado(ByVal Button As Object)
+    Private Sub CRTBAR1_Clicado(ByVal Button As Object) Handles CRTBAR1.Clicado
         On Error GoTo L1
         Select Case Button.Key
             Case "SAI"

@@ -1,5 +1,4 @@
 Imports System.Math
-Imports System.String
 Imports PontoImpAFD.CR77Lib
 Imports PontoImpAFD.CR77Const
 Imports PontoImpAFD.CR77Shared

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Reads and writes REPAFD001 rows as o77AFD objects; BDConexao and BDClasse must be set before any
+''' Reads and writes REPAFD001 rows as o77AFD003 objects; BDConexao and BDClasse must be set before any
 ''' database method, which otherwise raises 1002 or 1020.
 ''' </summary>
 Friend Class o77CadAFD
@@ -42,7 +42,7 @@ Friend Class o77CadAFD
         End Get
     End Property
     '
-    Default Public ReadOnly Property Item(ByVal pIndice As Short) As o77AFD
+    Default Public ReadOnly Property Item(ByVal pIndice As Short) As o77AFD003
         Get
             ' Microsoft.VisualBasic.Collection counts from 1; an index outside 1 to Contador
             ' raises an error.
@@ -67,7 +67,7 @@ Friend Class o77CadAFD
         '-------------------------------------------------------------------------------
         ' * Data - declara as variaveis de Trabalho
         '-------------------------------------------------------------------------------
-        Dim obj As o77AFD
+        Dim obj As o77AFD003
         Dim strSQL As String = ""
         '
         If (mCnx Is Nothing ) Then
@@ -108,7 +108,7 @@ Friend Class o77CadAFD
         End With
         '
         While mDset.EOF = False
-            obj = New o77AFD()
+            obj = New o77AFD003()
             '
             'INICIO MODIFICACOES
             With obj
@@ -136,7 +136,7 @@ Friend Class o77CadAFD
         mDset = Nothing
     End Sub
     '
-    Public Sub Inclui(ByVal pObjeto As o77AFD)
+    Public Sub Inclui(ByVal pObjeto As o77AFD003)
         Dim strSQL As String = ""
         If (mCnx Is Nothing ) Then
             Err.Raise(1002, "o77CadAFD:Inclui", Nothing, ctErr)
@@ -182,7 +182,7 @@ Friend Class o77CadAFD
         End With
     End Sub
     '
-    Public Sub Edita(ByVal pObjeto As o77AFD)
+    Public Sub Edita(ByVal pObjeto As o77AFD003)
         Dim strSQL As String = ""
         If (mCnx Is Nothing ) Then
             Err.Raise(1002, "o77CadAFD:Edita", Nothing, ctErr)
@@ -249,7 +249,7 @@ Friend Class o77CadAFD
         mDset = Nothing
     End Function
     '
-    Public Sub Exclui(ByVal pObjeto As o77AFD)
+    Public Sub Exclui(ByVal pObjeto As o77AFD003)
         Dim strSQL As String = ""
         If (mCnx Is Nothing ) Then
             Err.Raise(1002, "o77CadAFD:Exclui", Nothing, ctErr)
