@@ -671,14 +671,13 @@ Trata_Erro:
 10795:                      If (CDate6(.DataMarcacao) >= CDate6(DInicio) And CDate6(.DataMarcacao) <= CDate6(DTermino)) Then
 10800:
                             Else
-                                ' The same one-month shift is applied to each punch on its own, so
-                                ' punches outside the header period are booked to the adjacent
-                                ' competence.
+                                ' A punch outside the header period is booked to the adjacent
+                                ' competence: the month before or after the period's end.
                                 If CDate6(.DataMarcacao) < CDate6(DInicio) Then
-10805:                              .Competencia = Format6(DateAdd6("m", -1, .DataMarcacao), "YYYYMM", 0, 0)
+10805:                              .Competencia = Format6(DateAdd6("m", -1, DTermino), "YYYYMM", 0, 0)
 10810:
                                 ElseIf CDate6(.DataMarcacao) > CDate6(DTermino) Then
-10815:                              .Competencia = Format6(DateAdd6("m", 1, .DataMarcacao), "YYYYMM", 0, 0)
+10815:                              .Competencia = Format6(DateAdd6("m", 1, DTermino), "YYYYMM", 0, 0)
 10820:
                                 End If
                             End If

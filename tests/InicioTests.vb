@@ -46,31 +46,24 @@ Public Class InicioTests
 
     <Fact>
     Public Sub AtrasDaLicenca_AbreAJanelaPrincipalComMenusEmpresasEStatus()
-        Dim r As New Roteiro
-        Dim menus As String = "", ocultos As String = "", fonte As String = "", empresaStatus As String = Nothing
+        Dim menus As String = "", fonte As String = "", empresaStatus As String = Nothing
         Dim empresas As New List(Of String), escolhida As Integer = -1
-        r.Esperar("janela principal", Function() Roteiro.Aberta(Of MDICustom)() IsNot Nothing AndAlso Roteiro.Aberta(Of MDICustom)().Visible) _
-         .Fazer("ler e fechar", Sub()
-                                    Dim j As MDICustom = Roteiro.Aberta(Of MDICustom)()
-                                    For Each item As Windows.Forms.ToolStripItem In j.MenuStrip1.Items
-                                        If item.Available Then menus &= item.Text & ";" Else ocultos &= item.Text & ";"
-                                    Next
-                                    fonte = j.stBar.Panels(1).Text
-                                    empresaStatus = j.stBar.Panels(2).Text
-                                    For i As Integer = 0 To j.cbEmpresa.ListCount - 1
-                                        empresas.Add(j.cbEmpresa.List(i))
-                                    Next
-                                    escolhida = j.cbEmpresa.ListIndex
-                                    VBLibrary.VB6Methods.Unload6(j)
-                                End Sub)
+        Dim r As Roteiro = Programa.NaJanelaPrincipal(
+            Sub(passos)
+                passos.Fazer("ler a janela", Sub()
+                                                 Dim j As MDICustom = Programa.Principal()
+                                                 For Each item As Windows.Forms.ToolStripItem In j.MenuStrip1.Items
+                                                     If item.Available Then menus &= item.Text & ";"
+                                                 Next
+                                                 fonte = j.stBar.Panels(1).Text
+                                                 empresaStatus = j.stBar.Panels(2).Text
+                                                 For i As Integer = 0 To j.cbEmpresa.ListCount - 1
+                                                     empresas.Add(j.cbEmpresa.List(i))
+                                                 Next
+                                                 escolhida = j.cbEmpresa.ListIndex
+                                             End Sub)
+            End Sub)
 
-        Tela.Executar(Sub()
-                          Programa.Conectar()
-                          r.Iniciar()
-                          Programa.AbrirJanelaPrincipal()
-                      End Sub)
-
-        Assert.Equal("", r.Falha)
         Assert.Equal("&Arquivo;&Ponto Eletrônico;Aj&uda;", menus)
         Assert.Equal("PontoAFD", fonte)
         Assert.Equal({"001 - CONSTRUÇÃO ALFA LTDA", "002 - COMÉRCIO BETA S.A."}, empresas)
@@ -81,6 +74,43 @@ Public Class InicioTests
         Assert.Contains(r.Mensagens, Function(m) m.StartsWith("Seleção de Empresa") AndAlso m.Contains("286"))
         Assert.Equal("", empresaStatus)
         Assert.Equal(1, Banco.Contar("SELECT COUNT(*) FROM SIS_TRILHA_AUDITORIA WHERE traDescricao LIKE 'Entrada%' AND traUserID = 'ADMIN'"))
+    End Sub
+
+    <Fact>
+    Public Sub AtrasDaLicenca_SemEmpresasOuSemFiliaisAJanelaPrincipalFecha()
+        Banco.Executar("DELETE FROM EMPRESA")
+        Dim semEmpresas As Roteiro = Programa.ExecutarNaTela(New Roteiro)
+        Assert.Contains(semEmpresas.Mensagens, Function(m) m.StartsWith("Inicialização |") AndAlso m.Contains(" 519 "))
+
+        Banco.Preparar()
+        Banco.Executar("DELETE FROM FILIAL")
+        Dim semFiliais As Roteiro = Programa.ExecutarNaTela(New Roteiro)
+        Assert.Contains(semFiliais.Mensagens, Function(m) m.StartsWith("Inicialização |") AndAlso m.Contains(" 149 "))
+
+        Dim abertas As Integer = -1
+        Tela.Executar(Sub() abertas = Roteiro.AbertasDoTipo(Of Windows.Forms.Form)().Count)
+        Assert.Equal(0, abertas)
+    End Sub
+
+    <Fact>
+    Public Sub InicioAutomatico_AtrasDaLicenca_SemPastaSoRegistraNoLog()
+        Dim pasta As String = Programa.NovaPasta("sempasta")
+        Dim gravaLog As Reflection.FieldInfo = GetType(A_Main).GetField("mGravaLog", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim caminho As String = A_Main.sCaminho
+        gravaLog.SetValue(Nothing, "TRUE")
+        A_Main.sCaminho = Path.Combine(pasta, "config.ini")
+        Try
+            Programa.ExecutarNaTela(New Roteiro, "/S", "")
+        Finally
+            gravaLog.SetValue(Nothing, "")
+            A_Main.sCaminho = caminho
+        End Try
+
+        ' After the connection's own lines, the main window's load logs that there is no folder.
+        Dim log As String() = File.ReadAllLines(Path.Combine(pasta, "imp_log.txt"))
+        Assert.All(log.Skip(log.Length - 2), Sub(linha) Assert.EndsWith("]gsCommand: /S - oRegParam.DiretorioConex:  - HSIS.CodEmpresa: 001", linha))
+        Assert.DoesNotContain(log.Take(log.Length - 2), Function(linha) linha.Contains("gsCommand"))
+        Assert.Equal(0, Banco.Contar("SELECT COUNT(*) FROM CPA_AFD_TR1"))
     End Sub
 
 End Class

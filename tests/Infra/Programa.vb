@@ -88,4 +88,40 @@ Friend Module Programa
         VBLibrary.VB6Methods.Load6(janela)
     End Sub
 
+    ''' <summary>
+    ''' Runs a start behind the licence on the window thread, with r driving the windows, until the
+    ''' main window has gone; pasta is the folder of the unattended start.
+    ''' </summary>
+    Function ExecutarNaTela(ByVal r As Roteiro, Optional ByVal comando As String = "", Optional ByVal pasta As String = "") As Roteiro
+        Tela.Executar(Sub()
+                          Conectar(comando)
+                          r.Iniciar()
+                          Try
+                              AbrirJanelaPrincipal(pasta)
+                          Finally
+                              r.Parar()
+                          End Try
+                      End Sub)
+        Assert.Equal("", r.Falha)
+        Return r
+    End Function
+
+    ''' <summary>
+    ''' The interactive start behind the licence with the main window driven by passos: they run
+    ''' once the window is up, and the window is closed after them if they left it open.
+    ''' </summary>
+    Function NaJanelaPrincipal(ByVal passos As Action(Of Roteiro)) As Roteiro
+        Dim r As New Roteiro
+        r.Esperar("janela principal", Function() Principal() IsNot Nothing AndAlso Principal().Visible)
+        passos(r)
+        r.Fazer("fechar a janela principal", Sub()
+                                                 If Principal() IsNot Nothing Then VBLibrary.VB6Methods.Unload6(Principal())
+                                             End Sub)
+        Return ExecutarNaTela(r)
+    End Function
+
+    Function Principal() As MDICustom
+        Return Roteiro.Aberta(Of MDICustom)()
+    End Function
+
 End Module

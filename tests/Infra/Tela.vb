@@ -75,9 +75,34 @@ Friend Class Roteiro
 
     ''' <summary>
     ''' A step that does acao once, posted to the window thread so that a modal window it opens
-    ''' does not stop the timer.
+    ''' does not stop the timer; the step is done when acao has returned.
     ''' </summary>
     Function Fazer(ByVal descricao As String, ByVal acao As Action) As Roteiro
+        Dim postado As Boolean = False, feito As Boolean = False
+        Passos.Enqueue(Function()
+                           Me.Descricao = descricao
+                           If Not postado Then
+                               postado = True
+                               Postador.BeginInvoke(Sub()
+                                                        Try
+                                                            acao()
+                                                        Catch ex As Exception
+                                                            Falha = descricao & ": " & ex.ToString()
+                                                        Finally
+                                                            feito = True
+                                                        End Try
+                                                    End Sub)
+                           End If
+                           Return feito
+                       End Function)
+        Return Me
+    End Function
+
+    ''' <summary>
+    ''' A step that posts acao and goes on at once: for an action that opens a modal window, which
+    ''' the next steps then drive.
+    ''' </summary>
+    Function Disparar(ByVal descricao As String, ByVal acao As Action) As Roteiro
         Passos.Enqueue(Function()
                            Me.Descricao = descricao
                            Postador.BeginInvoke(acao)
@@ -98,11 +123,13 @@ Friend Class Roteiro
         Relogio.Start()
     End Sub
 
-    ReadOnly Property Terminado As Boolean
-        Get
-            Return Passos.Count = 0
-        End Get
-    End Property
+    ''' <summary>
+    ''' Stops the timer once the windows it drove have closed.
+    ''' </summary>
+    Sub Parar()
+        Relogio.Stop()
+        Relogio.Dispose()
+    End Sub
 
     Private Sub Relogio_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Relogio.Tick
         For Each janela As Form In AbertasDoTipo(Of Form)()
@@ -125,12 +152,9 @@ Friend Class Roteiro
             Falha = "Tempo esgotado em: " & Descricao
             Passos.Clear()
         End If
-        If Falha <> "" Then
-            For Each janela As Form In AbertasDoTipo(Of Form)()
-                janela.Close()
-            Next
-        End If
-        If Passos.Count = 0 AndAlso AbertasDoTipo(Of Form)().Count = 0 Then Relogio.Stop()
+        ' After a failure the windows are closed newest first, one a tick, so that a modal window
+        ' ends its own loop before the windows beneath it close.
+        If Falha <> "" AndAlso AbertasDoTipo(Of Form)().Count > 0 Then AbertasDoTipo(Of Form)()(0).Close()
     End Sub
 
     ''' <summary>
