@@ -51,8 +51,8 @@ Module CR77Const
     End Enum
 
     ''' <summary>
-    ''' Icon and button arguments of CRGerenciadorDeErros.CR_ExibeErros: an error icon, and whether
-    ''' the message offers Yes/No.
+    ''' Arguments of CRGerenciadorDeErros.CR_ExibeErros: the error icon (third), and the flag of
+    ''' the fifth, 1 for a number of the message catalogue and 0 for an error with its description.
     ''' </summary>
     Public Const mdErro As Short = 16
     Public Const ctSim As Short = 1

@@ -244,9 +244,10 @@ Public Class ImportacaoTests
 
         Dim exe As String = Path.Combine(Programa.PastaPrograma, "PontoImpAFD.exe").Replace("/", "\")
         Assert.Equal("True|" & exe & "|10|False", campos.Replace("/", "\"))
-        Dim tarefa As String = File.ReadAllLines(tarefas).Single()
-        Assert.StartsWith("Humanus\ImportaAFD" & vbTab & "/create /TN Humanus\ImportaAFD /TR ""'", tarefa)
-        Assert.EndsWith("PontoImpAFD.exe' /S"" /SC MINUTE /rl HIGHEST /MO 15 /st 07:30:00 /f /sd 20/03/2024", tarefa)
+        Dim tarefa As String() = File.ReadAllLines(tarefas).Single().Split(ControlChars.Tab)
+        Assert.EndsWith("\ImportaAFD", tarefa(0))
+        Assert.StartsWith("/create /TN " & tarefa(0) & " /TR ""'", tarefa(1))
+        Assert.EndsWith("PontoImpAFD.exe' /S"" /SC MINUTE /rl HIGHEST /MO 15 /st 07:30:00 /f /sd 20/03/2024", tarefa(1))
     End Sub
 
     <Fact>

@@ -113,4 +113,18 @@ Public Class InicioTests
         Assert.Equal(0, Banco.Contar("SELECT COUNT(*) FROM CPA_AFD_TR1"))
     End Sub
 
+    <Fact>
+    Public Sub InicioSemConfiguracaoDaVersao_TerminaSemConectar()
+        Banco.Opcao(9, 12, "1")
+        Dim pasta As String = Programa.NovaPasta("semconfiguracao")
+        Programa.Copiar(pasta)
+        ' The same program with a configuration only for another version.
+        Dim configuracao As String = Path.Combine(pasta, "CRCfgMgr80.ini")
+        File.WriteAllText(configuracao, File.ReadAllText(configuracao).Replace(" 8.0]", " 7.9]"))
+
+        Assert.Equal(0, Programa.Executar(pasta, ""))
+
+        Assert.Equal(0, Banco.Contar("SELECT COUNT(*) FROM SIS_ESTACAO_TRABALHO"))
+    End Sub
+
 End Class

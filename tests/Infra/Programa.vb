@@ -28,10 +28,10 @@ Friend Module Programa
     End Function
 
     ''' <summary>
-    ''' Copies the program into a folder of its own (config.ini and imp_log.txt go beside the
-    ''' executable), runs it under Mono with argumentos and returns its exit code.
+    ''' Copies the program into a folder of its own: config.ini and imp_log.txt go beside the
+    ''' executable.
     ''' </summary>
-    Function Executar(ByVal pasta As String, ByVal argumentos As String) As Integer
+    Sub Copiar(ByVal pasta As String)
         For Each arquivo As String In Directory.GetFiles(PastaPrograma)
             Dim nome As String = Path.GetFileName(arquivo)
             If nome.StartsWith("PontoImpAFD.exe") OrElse nome.EndsWith(".ini") OrElse
@@ -39,6 +39,14 @@ Friend Module Programa
                 File.Copy(arquivo, Path.Combine(pasta, nome), True)
             End If
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Runs the program copied into pasta (copying it first when it is not there) under Mono with
+    ''' argumentos and returns its exit code.
+    ''' </summary>
+    Function Executar(ByVal pasta As String, ByVal argumentos As String) As Integer
+        If Not File.Exists(Path.Combine(pasta, "PontoImpAFD.exe")) Then Copiar(pasta)
         Dim inicio As New ProcessStartInfo("mono", """" & Path.Combine(pasta, "PontoImpAFD.exe") & """ " & argumentos) With {
             .UseShellExecute = False, .WorkingDirectory = pasta}
         Using processo As Process = Process.Start(inicio)
@@ -56,8 +64,8 @@ Friend Module Programa
     ''' or, with "/S" in comando, of the unattended start through A_Main's local routines.
     ''' </summary>
     Sub Conectar(Optional ByVal comando As String = "")
-        HSIS = New TD_HUMANUS
-        ZENTATRA = New TD_HUMANUS
+        HSIS = Nothing
+        ZENTATRA = Nothing
         HConexLoginAtivo = New CRLgnMgr80.CRGerenciadorLogin.TD_ConexLoginAtivo
         oConexaoAtiva = New CRCnxMgr80.TD_ConexaoAtiva
         oModObj = Nothing
