@@ -18,6 +18,12 @@ Namespace ADODB
         ' The "Provider=...;" entry of an ADO connection string; ADO reads it, ODBC must not get it.
         Private Shared ReadOnly ProviderEntry As New Regex("(?:^|(?<=;))\s*Provider\s*=\s*([^;]*);?", RegexOptions.IgnoreCase)
 
+        Private Const LC_NUMERIC As Integer = 1
+
+        <System.Runtime.InteropServices.DllImport("libc")>
+        Private Shared Function setlocale(ByVal category As Integer, ByVal locale As String) As IntPtr
+        End Function
+
         Private mOdbc As OdbcConnection
         Private mConnectionString As String = ""
         Private mConnectionTimeout As Integer = 15
@@ -125,6 +131,10 @@ Namespace ADODB
             If Password <> "" Then odbcString = "PWD=" & Password & ";" & odbcString
             If UserID <> "" Then odbcString = "UID=" & UserID & ";" & odbcString
 
+            ' The driver writes numbers as text with the C library's decimal point, which a
+            ' locale such as pt_BR makes a comma; Mono reads that text as invariant, so 1,50
+            ' would come back as 150. The C library keeps the point for numbers.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then setlocale(LC_NUMERIC, "C")
             Dim connection As New OdbcConnection(odbcString)
             connection.ConnectionTimeout = mConnectionTimeout
             Try
@@ -170,10 +180,6 @@ Namespace ADODB
         ''' </summary>
         Friend Function Run(ByVal commandText As String, ByVal parameters As Parameters, ByRef recordsAffected As Integer) As Recordset
             If mOdbc Is Nothing Then Throw AdoErrors.Create(AdoErrors.ErrInvalidConnection, "ADODB.Connection")
-            ' Mono's ODBC layer turns numeric values to and from text in the current culture, so
-            ' under a decimal comma 1.50 would read as 150; the driver's text is invariant.
-            Dim culture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
-            System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.InvariantCulture
             Try
                 Using command As New OdbcCommand(commandText, mOdbc)
                     command.CommandTimeout = mCommandTimeout
@@ -189,8 +195,6 @@ Namespace ADODB
                 End Using
             Catch ex As OdbcException
                 Throw AdoErrors.FromOdbc(ex, AdoErrors.ErrInCommand)
-            Finally
-                System.Threading.Thread.CurrentThread.CurrentCulture = culture
             End Try
         End Function
 

@@ -89,8 +89,8 @@ Namespace CRLibFAD80
         ''' <summary>
         ''' The value of a module option as text: cfgValorString, else cfgValorInt, cfgValorDec (in
         ''' the current culture: "1,5" under pt-BR) or cfgValorData (dd/mm/yyyy) of the
-        ''' SIS_OPCAO_MODULO row (the one of lowest cfgTipo); "" when the option has no row. True when the read ran (with or without a row), False
-        ''' when it failed (see CR_CodErro): the program only tests the value, and its one test of
+        ''' SIS_OPCAO_MODULO row (the one of lowest cfgTipo); "" when the option has no row. True when
+        ''' the read ran (with or without a row), False when it failed (see CR_CodErro): the program only tests the value, and its one test of
         ''' the result (CR77Lib.4 CR_f77GetIDEstacao) reads the value only after True.
         ''' </summary>
         Public Function CR_fGetOpcaoModulo(ByVal pNroModulo As Short, ByVal pNroOpcao As Short, ByRef pValor As String) As Boolean
@@ -98,7 +98,7 @@ Namespace CRLibFAD80
             LimpaErro()
             Try
                 Dim rs As ADODB.Recordset = BancoDados.Executa(Conexao(),
-                    "SELECT cfgValorString, cfgValorInt, CAST(cfgValorDec AS VARCHAR(40)) AS cfgValorDec, cfgValorData FROM SIS_OPCAO_MODULO WHERE cfgNroModulo = ? AND cfgNroOpcao = ? ORDER BY cfgTipo",
+                    "SELECT cfgValorString, cfgValorInt, cfgValorDec, cfgValorData FROM SIS_OPCAO_MODULO WHERE cfgNroModulo = ? AND cfgNroOpcao = ? ORDER BY cfgTipo",
                     pNroModulo, pNroOpcao)
                 If Not rs.EOF Then pValor = ValorOpcao(rs)
                 rs.Close()
@@ -114,12 +114,8 @@ Namespace CRLibFAD80
             If Not IsDBNull(texto) Then Return CStr(texto)
             Dim inteiro As Object = rs.Fields("cfgValorInt").Value
             If Not IsDBNull(inteiro) Then Return CLng(inteiro).ToString(CultureInfo.InvariantCulture)
-            ' The decimal comes as the server's text ("1.5"): read that way it does not depend on
-            ' how the driver converts numbers under the current culture.
             Dim numero As Object = rs.Fields("cfgValorDec").Value
-            If Not IsDBNull(numero) Then
-                Return Decimal.Parse(CStr(numero).Trim(), NumberStyles.Float, CultureInfo.InvariantCulture).ToString(CultureInfo.CurrentCulture)
-            End If
+            If Not IsDBNull(numero) Then Return CDec(numero).ToString(CultureInfo.CurrentCulture)
             Dim data As Object = rs.Fields("cfgValorData").Value
             If Not IsDBNull(data) Then Return CDate(data).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
             Return ""

@@ -8,86 +8,30 @@ Namespace CRComum
     ''' database class, user, station name and module. The sign-in stand-in fills it when it gives
     ''' a profile and clears the user on logout.
     ''' </summary>
-    Friend NotInheritable Class SessaoLogin
+    Friend Module SessaoLogin
 
-        Private Shared ReadOnly mTrava As New Object()
-        Private Shared mConexao As ADODB.Connection
-        Private Shared mCnxString As String = ""
-        Private Shared mClasseBD As Short
-        Private Shared mUserID As String = ""
-        Private Shared mNomeEstacao As String = ""
-        Private Shared mNroModulo As Short
+        Friend Conexao As ADODB.Connection
+        Friend CnxString As String = ""
+        Friend ClasseBD As Short
+        Friend UserID As String = ""
+        Friend NomeEstacao As String = ""
+        Friend NroModulo As Short
 
-        Private Sub New()
-        End Sub
-
-        Friend Shared Sub Registra(ByVal conexao As ADODB.Connection, ByVal cnxString As String, ByVal classeBD As Short,
-                                   ByVal userID As String, ByVal nomeEstacao As String, ByVal nroModulo As Short)
-            SyncLock mTrava
-                mConexao = conexao
-                mCnxString = If(cnxString, "")
-                mClasseBD = classeBD
-                mUserID = If(userID, "")
-                mNomeEstacao = If(nomeEstacao, "")
-                mNroModulo = nroModulo
-            End SyncLock
+        Friend Sub Registra(ByVal pConexao As ADODB.Connection, ByVal pCnxString As String, ByVal pClasseBD As Short,
+                            ByVal pUserID As String, ByVal pNomeEstacao As String, ByVal pNroModulo As Short)
+            Conexao = pConexao
+            CnxString = If(pCnxString, "")
+            ClasseBD = pClasseBD
+            UserID = If(pUserID, "")
+            NomeEstacao = If(pNomeEstacao, "")
+            NroModulo = pNroModulo
         End Sub
 
         ''' <summary>Ends the signed-in user's session; the database settings are kept.</summary>
-        Friend Shared Sub Encerra()
-            SyncLock mTrava
-                mUserID = ""
-            End SyncLock
+        Friend Sub Encerra()
+            UserID = ""
         End Sub
 
-        Friend Shared ReadOnly Property Conexao() As ADODB.Connection
-            Get
-                SyncLock mTrava
-                    Return mConexao
-                End SyncLock
-            End Get
-        End Property
-
-        Friend Shared ReadOnly Property CnxString() As String
-            Get
-                SyncLock mTrava
-                    Return mCnxString
-                End SyncLock
-            End Get
-        End Property
-
-        Friend Shared ReadOnly Property ClasseBD() As Short
-            Get
-                SyncLock mTrava
-                    Return mClasseBD
-                End SyncLock
-            End Get
-        End Property
-
-        Friend Shared ReadOnly Property UserID() As String
-            Get
-                SyncLock mTrava
-                    Return mUserID
-                End SyncLock
-            End Get
-        End Property
-
-        Friend Shared ReadOnly Property NomeEstacao() As String
-            Get
-                SyncLock mTrava
-                    Return mNomeEstacao
-                End SyncLock
-            End Get
-        End Property
-
-        Friend Shared ReadOnly Property NroModulo() As Short
-            Get
-                SyncLock mTrava
-                    Return mNroModulo
-                End SyncLock
-            End Get
-        End Property
-
-    End Class
+    End Module
 
 End Namespace
