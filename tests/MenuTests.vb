@@ -117,4 +117,33 @@ Public Class MenuTests
         Assert.Equal(0, abertas)
     End Sub
 
+    <Fact>
+    Public Sub InicioDaEmpresa_AtrasDaChave_AplicaOsParametrosDeInicializacao()
+        For Each parametro As Object() In {New Object() {"1", 1}, New Object() {"2", 11}, New Object() {"2", 15}}
+            Banco.Executar("UPDATE PARAMETRO_INICIALIZACAO SET parIniConteudo = ? WHERE parIniNroParam = ?", parametro)
+        Next
+        Dim lidos As Boolean, semParametros As Boolean = True, valores As String = ""
+        Dim r As New Roteiro
+
+        Tela.Executar(Sub()
+                          Programa.Conectar()
+                          HSIS.CodEmpresa = "002"
+                          r.Iniciar()
+                          Try
+                              lidos = CR77Lib.CR_f76LeParamInicializacao()
+                              valores = CR77Lib.P_EmpLotac & "|" & CR77Lib.P_EmpCargo & "|" & CR77Lib.P_EmpTabSalar & "|" & CR77Lib.P_InsCIPA & "|" & CR77Lib.P_InsControleMatricula & "|" & CR77Lib.P_InsMatriculaPorAgrupamento
+                              Banco.Executar("DELETE FROM PARAMETRO_INICIALIZACAO")
+                              semParametros = CR77Lib.CR_f76LeParamInicializacao()
+                          Finally
+                              r.Parar()
+                          End Try
+                      End Sub)
+
+        ' Content "1" takes the codes shared by every company (000), any other the company's own.
+        Assert.True(lidos)
+        Assert.Equal("000|002|002|2|2|1", valores)
+        Assert.False(semParametros)
+        Assert.Contains(r.Mensagens, Function(m) m.StartsWith("Parâm. de Inicialização |") AndAlso m.Contains(" 732 "))
+    End Sub
+
 End Class
