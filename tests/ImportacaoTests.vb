@@ -27,7 +27,7 @@ Public Class ImportacaoTests
                                              Dim tela As f77Importacao = Roteiro.Aberta(Of f77Importacao)()
                                              tela.txtdir.Text = pasta
                                              tela.cmdImporta.PerformClick()
-                                             For i As Integer = 0 To tela.lstLog.ListCount - 1
+                                             For i As Integer = 0 To tela.lstLog.Items.Count - 1
                                                  log.Add(tela.lstLog.Items(i).ToString())
                                              Next
                                          End Sub)

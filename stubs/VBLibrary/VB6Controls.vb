@@ -297,60 +297,18 @@ Namespace VBLibrary
     Public Class VB6ListBox
         Inherits ListBox
 
-        Private _newIndex As Integer = -1
-
         Public Sub AddItem(ByVal Item As String, Optional ByVal Index As Integer = -1)
             If Index < 0 Then
-                _newIndex = Items.Add(Item)
+                Items.Add(Item)
             Else
                 If Index > Items.Count Then Err.Raise(5)
                 Items.Insert(Index, Item)
-                _newIndex = Index
             End If
         End Sub
 
         Public Sub Clear()
             Items.Clear()
-            _newIndex = -1
         End Sub
-
-        Public ReadOnly Property ListCount As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-
-        Public Property ListIndex As Integer
-            Get
-                Return SelectedIndex
-            End Get
-            Set(ByVal value As Integer)
-                SelectedIndex = value
-            End Set
-        End Property
-
-        Public ReadOnly Property NewIndex As Integer
-            Get
-                Return _newIndex
-            End Get
-        End Property
-
-        ''' <summary>Whether item Index is selected.</summary>
-        Public Property Selected(ByVal Index As Integer) As Boolean
-            Get
-                Return GetSelected(Index)
-            End Get
-            Set(ByVal value As Boolean)
-                SetSelected(Index, value)
-            End Set
-        End Property
-
-        ''' <summary>Number of selected items.</summary>
-        Public ReadOnly Property SelCount As Integer
-            Get
-                Return SelectedIndices.Count
-            End Get
-        End Property
 
     End Class
 

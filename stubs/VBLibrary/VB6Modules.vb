@@ -131,16 +131,6 @@ Namespace VBLibrary
             Return Value
         End Function
 
-        ''' <summary>VB6 VarPtr: there is no address of a .NET variable to give, so this always fails.</summary>
-        Public Function VarPtr6(ByVal Variable As Object) As Integer
-            Throw New NotSupportedException("VarPtr6: variables have no fixed address in .NET.")
-        End Function
-
-        ''' <summary>VB6 StrPtr: there is no address of a .NET string to give, so this always fails.</summary>
-        Public Function StrPtr6(ByVal Text As String) As Integer
-            Throw New NotSupportedException("StrPtr6: strings have no fixed address in .NET.")
-        End Function
-
     End Module
 
     Public Module VB6Support
