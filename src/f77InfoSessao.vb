@@ -245,7 +245,7 @@ TrataErro:
             .Rows = 15
             .CellAlignment = VBLibrary.MSFlexGridLib.AlignmentSettings.flexAlignLeftBottom
             .ColWidth(0) = 2200
-            .ColWidth(1) = .Width - 2200
+            .ColWidth(1) = .Width * VisualBasic6_Support.Screen6.TwipsPerPixelX - 2200
 
             'MÓDULO
             .Row = 0

@@ -68,6 +68,7 @@ Public Class MenuTests
         Dim suporte As String = Path.Combine(Path.GetTempPath(), "Suporte.txt")
         File.WriteAllText(suporte, "Ligar para o suporte")
         Dim linhas As New Dictionary(Of String, String), nota As String = "", fechada As Boolean
+        Dim larguraDaGrade, larguraDasColunas As Integer
         Try
             Programa.NaJanelaPrincipal(
                 Sub(r)
@@ -79,6 +80,8 @@ Public Class MenuTests
                                                             If sobre.grDados.TextMatrix(i, 0) <> "" Then linhas(sobre.grDados.TextMatrix(i, 0)) = sobre.grDados.TextMatrix(i, 1)
                                                         Next
                                                         linhas("Versão (rótulo)") = sobre.lblVersao.Caption
+                                                        larguraDaGrade = sobre.grDados.Width
+                                                        larguraDasColunas = sobre.grDados.DataGridView.Columns(0).Width + sobre.grDados.DataGridView.Columns(1).Width
                                                         nota = sobre.txDados.Text
                                                         sobre.txDados.Text = "Novo telefone do suporte"
                                                         Botao(sobre.CRTBAR1, "SALVA").PerformClick()
@@ -97,6 +100,8 @@ Public Class MenuTests
             Assert.Equal("Standard", linhas("Licença do Módulo"))
             Assert.Equal("PontoAFD", linhas("Banco de Dados"))
             Assert.Equal("Ligada", linhas("Auditoria"))
+            ' Column 1 takes what the grid's width leaves after column 0, to a pixel's rounding.
+            Assert.InRange(larguraDasColunas, larguraDaGrade - 1, larguraDaGrade + 1)
             Assert.StartsWith("Ligar para o suporte", nota)
             Assert.Equal("Novo telefone do suporte", File.ReadAllText(suporte).TrimEnd())
             Assert.False(fechada)
