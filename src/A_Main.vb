@@ -143,10 +143,9 @@ Module A_Main
                 ' Lines are upper-cased before matching, so values read here are upper-case too.
                 ' The data source is later compared case-insensitively.
                 linha = linha.ToUpper
-                ' A blank line ends Main at once: no later key is read and the main window is not
-                ' opened.
+                ' A blank line is skipped; reading goes on with the next line.
                 If linha = "" Then
-                    Exit Sub
+                    Continue While
                 End If
                 ' Keys are matched by substring and tested in this order, so the first key found
                 ' anywhere in the line decides how it is read.
@@ -538,7 +537,7 @@ erro:
                         Else
 552:                        If Silecioso Then
 555:                            If mNroFonteODBC > 0 Then
-556:                                If mNroFonteODBC > mRegs.Count + 1 Then
+556:                                If mNroFonteODBC > mRegs.Count Then
 557:                                    For nCont = 1 To mRegs.Count
 558:                                        mReg = CType(mRegs.Item(nCont), CRCfgMgr80.CRRegConexao)
 559:                                        If mReg.DSNDefault = 1 Then
@@ -624,6 +623,7 @@ erro:
 
 631:        sAbreConexao(pTipoCursor, bB1)
         Catch ex As Exception
+            mCon = Nothing
 
             Dim msg As String = "CR_AbreConexao (local) ex.mess: " & ex.Message & " - erl:" & Erl() & " - Stack: " & ex.StackTrace
             gravaLog(msg)
@@ -658,11 +658,11 @@ erro:
 672:            If mReg.TipoBD = HConst.ConstBaseMSSQLSrv Then
 673:                If mReg.Trusted = True Then
 675:                    mBDCnxString = "DSN=" & mReg.FonteDados
-676:                    mBDCnxStrRelats = "DSN=" & mDSNRel & ";UID= ;PWD="
+676:                    mBDCnxStrRelats = "DSN=" & mDSNRel & ";UID=<<Use Integrated Security>>"
 677:
                     Else
 678:                    mBDCnxString = "DSN=" & mReg.FonteDados & ";UID=" & mReg.UserID & ";PWD=" & mReg.UserPWD
-679:                    mBDCnxStrRelats = "DSN=" & mReg.Servidor & ";DSQ=" & mReg.FonteDados & ";UID=<<Use Integrated Security>>"
+679:                    mBDCnxStrRelats = "DSN=" & mReg.Servidor & ";DSQ=" & mReg.FonteDados & ";UID=" & mReg.UserID & ";PWD=" & mReg.UserPWD
 680:
                     End If
 681:

@@ -32,7 +32,7 @@ Public Class InicioTests
         Dim pasta As String = Programa.NovaPasta("automatico")
         Dim pastaAfd As String = Programa.NovaPasta("afd")
         File.WriteAllText(Path.Combine(pastaAfd, "relogio.txt"), Afd.Arquivo(Afd.Marcacao(1, "05022024", "0800", "12345678901")))
-        File.WriteAllLines(Path.Combine(pasta, "config.ini"), {"ODBC=PontoAFD", "USUARIO=ADMIN", "DIASAFD=30", "GRAVALOG=TRUE"})
+        File.WriteAllLines(Path.Combine(pasta, "config.ini"), {"ODBC=PontoAFD", "USUARIO=ADMIN", "", "DIASAFD=30", "GRAVALOG=TRUE"})
 
         Assert.Equal(0, Programa.Executar(pasta, "/S -path " & pastaAfd))
 
