@@ -94,6 +94,9 @@ Fim:
         End If
 
 Fim:
+        If Rec IsNot Nothing Then
+            Rec.Close()
+        End If
         Rec = Nothing
         Exit Function
 Trata_Erro:
@@ -632,7 +635,7 @@ Fim:
         CR_f76ConfirmaEncerramento = False
         aux = ""
         'Confirma o encerramento
-        Dim sKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\Mitadex\\8.0\\Aplicativo", True)
+        Dim sKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\Mitadex\\8.0\\Aplicativo", False)
         If Not IsNothing(sKey) Then
             aux = CType(sKey.GetValue("ConfirmaFechamModulo"), String)
         End If
