@@ -98,6 +98,7 @@ Partial Module CR77Lib
             ' and leaves every PC_ global as it was.
             If Ret = "" Then
                 CR_sGetIniParamCalc = False
+                YourKey1.Close()
                 Exit Function
             End If
             Ret = YourKey1.GetValue("Competencia")
@@ -129,6 +130,7 @@ Partial Module CR77Lib
             Site = YourKey1.GetValue("Status")
             ' Status "1" means the payroll is closed. Any other value means open.
             PC_fFolhaFechada = (Val(Site) = 1)
+            YourKey1.Close()
         End If
 
     End Function
@@ -160,37 +162,43 @@ Partial Module CR77Lib
         If IsNothing(YourKey) Then
             YourKey = Registry.CurrentUser.OpenSubKey("SOFTWARE", True)
             'AVISO: criando Chave Principal. Não pode excluí-la se existir alguma customização no registro
-            YourKey.CreateSubKey("Mitadex")
+            YourKey.CreateSubKey("Mitadex").Close()
         End If
+        YourKey.Close()
 
         YourKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Mitadex\\" & CR77LibLogin.HSIS.VERSAO, True)
 
         If IsNothing(YourKey) Then
             YourKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Mitadex", True)
-            YourKey.CreateSubKey(CR77LibLogin.HSIS.VERSAO)
+            YourKey.CreateSubKey(CR77LibLogin.HSIS.VERSAO).Close()
         End If
+        YourKey.Close()
 
         YourKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Mitadex\\" & CR77LibLogin.HSIS.VERSAO, True)
 
         If Not IsNothing(YourKey) Then
             'Cria CHAVE DO BD MODELO
+            Dim vPai As RegistryKey = YourKey
             YourKey = YourKey.OpenSubKey(CR77LibLogin.HSIS.BDModelo, True)
 
             If IsNothing(YourKey) Then
                 'vou incluir se não existir, senao denuncia um erro inexistente
-                YourKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Mitadex\\" & CR77LibLogin.HSIS.VERSAO, True)
-                YourKey.CreateSubKey(CR77LibLogin.HSIS.BDModelo)
+                YourKey = vPai
+                YourKey.CreateSubKey(CR77LibLogin.HSIS.BDModelo).Close()
                 YourKey = YourKey.OpenSubKey(CR77LibLogin.HSIS.BDModelo, True)
 
             End If
+            vPai.Close()
 
+            vPai = YourKey
             YourKey = YourKey.OpenSubKey(CR77LibLogin.HSIS.CodEmpresa, True)
 
             If IsNothing(YourKey) Then
-                YourKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\\Mitadex\\" & CR77LibLogin.HSIS.VERSAO & "\\" & CR77LibLogin.HSIS.BDModelo, True)
-                YourKey.CreateSubKey(CR77LibLogin.HSIS.CodEmpresa)
+                YourKey = vPai
+                YourKey.CreateSubKey(CR77LibLogin.HSIS.CodEmpresa).Close()
                 YourKey = YourKey.OpenSubKey(CR77LibLogin.HSIS.CodEmpresa, True)
             End If
+            vPai.Close()
 
             If Not IsNothing(YourKey) Then
                 ' Today's date goes into DataSelecao. The reader treats a non-empty DataSelecao as
@@ -216,6 +224,7 @@ Partial Module CR77Lib
                 YourKey.SetValue("Filial", Trim(oLib.CR_fAjustaDireita(CStr(I_iNroFilial), 4, "0")))
                 YourKey.SetValue("TipoInterno", CStr(PC_iTipoFlCalc))
                 YourKey.SetValue("Status", IIf(PC_fFolhaFechada, "1", "0"))
+                YourKey.Close()
             End If
         End If
     End Sub
@@ -719,6 +728,7 @@ TrataErro:
 
         'Chama EXE do relatório
         sAbreCustom(vTitulo, Comando, Param)
+        vIDCustom = vIDUltimoCustom
 
         VB6Methods.DoEvents6()
 
@@ -748,10 +758,17 @@ TrataErro:
 
     End Sub
 
+    Private vIDUltimoCustom As Integer
+
+    Private Sub sLiberaProcesso(ByVal sender As Object, ByVal e As System.EventArgs)
+        CType(sender, System.Diagnostics.Process).Dispose()
+    End Sub
+
     Private Sub sAbreCustom(ByVal Tit As String, ByVal EXE As String, ByVal param As String)
 
         Dim result As Integer
         Dim i As Short = 0
+        vIDUltimoCustom = 0
 
         Try
             Dim Parametros As String = ""
@@ -785,7 +802,13 @@ TrataErro:
                 Start.Arguments = Parametros
                 Start.RedirectStandardOutput = True
                 Start.RedirectStandardError = True
-                Dim pgm As IntPtr = System.Diagnostics.Process.Start(Start).Handle
+                Dim vProc As System.Diagnostics.Process = System.Diagnostics.Process.Start(Start)
+                Dim pgm As IntPtr = vProc.Handle
+                vIDUltimoCustom = vProc.Id
+                vProc.BeginOutputReadLine()
+                vProc.BeginErrorReadLine()
+                AddHandler vProc.Exited, AddressOf sLiberaProcesso
+                vProc.EnableRaisingEvents = True
                 i = 7
                 System.Windows.Forms.Application.DoEvents()
 
