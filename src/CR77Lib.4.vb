@@ -180,28 +180,41 @@ L2:
 
                     RegkObjLocal = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\Humanus", True)
                     If IsNothing(RegkObjLocal) Then
-                        RegkObj.CreateSubKey("Humanus")
+                        RegkObj.CreateSubKey("Humanus").Close()
+                    Else
+                        RegkObjLocal.Close()
                     End If
+                    If Not IsNothing(RegkObj) Then RegkObj.Close()
                     RegkObj = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\Humanus", True)
                     RegkObjLocal = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\Humanus\\" & HSIS.VERSAO, True)
                     If IsNothing(RegkObjLocal) Then
-                        RegkObj.CreateSubKey(HSIS.VERSAO)
+                        RegkObj.CreateSubKey(HSIS.VERSAO).Close()
+                    Else
+                        RegkObjLocal.Close()
                     End If
+                    If Not IsNothing(RegkObj) Then RegkObj.Close()
                     RegkObj = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\Humanus\\" & HSIS.VERSAO, True)
                     RegkObjLocal = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\Humanus\\" & HSIS.VERSAO & "\\" & HSIS.BDModelo, True)
 
                     If IsNothing(RegkObjLocal) Then
-                        RegkObj.CreateSubKey(HSIS.BDModelo)
+                        RegkObj.CreateSubKey(HSIS.BDModelo).Close()
+                    Else
+                        RegkObjLocal.Close()
                     End If
+                    If Not IsNothing(RegkObj) Then RegkObj.Close()
                     RegkObj = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\Humanus\\" & HSIS.VERSAO & "\\" & HSIS.BDModelo, True)
                     RegkObjLocal = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\Humanus\\" & HSIS.VERSAO & "\\" & HSIS.BDModelo & "\\" & HSIS.CodEmpresa, True)
                     If IsNothing(RegkObjLocal) Then
-                        RegkObj.CreateSubKey(HSIS.CodEmpresa)
+                        RegkObj.CreateSubKey(HSIS.CodEmpresa).Close()
+                    Else
+                        RegkObjLocal.Close()
                     End If
+                    If Not IsNothing(RegkObj) Then RegkObj.Close()
                     RegkObj = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\Humanus\\" & HSIS.VERSAO & "\\" & HSIS.BDModelo & "\\" & HSIS.CodEmpresa, True)
                     If Not IsNothing(RegkObj) Then
                         ' The selection date is stored as dd/mm/yyyy text under the company key.
                         RegkObj.SetValue("DataSelecao", VBLibrary.VB6Methods.Format6(Today, "dd/mm/yyyy", 0, 0))
+                        RegkObj.Close()
                     End If
 
                     With oModObj
