@@ -52,6 +52,7 @@ Partial Module CR77Lib
                 pSQL = pSQL & ")"
             End If
 
+            pRs.Close()
             pRs = HSIS.BDConexao.Execute(pSQL)
             If Not pRs.EOF Then
 
@@ -68,6 +69,7 @@ Partial Module CR77Lib
         If VB.Right(VisualBasic6_Support.App6.Path, 4) = "\PRJ" Then
 
             pRetorno = False
+            If Not pRs Is Nothing Then pRs.Close()
 
         Else
 
@@ -157,7 +159,7 @@ Fim_GridToXcell:
 
 Err_KIT_PontoWeb_Relatorio_T:
 
-        MsgBox6("ATENÇÃO - Para essa funcionalidade é obrigatória a instalação do Excel!")
+        MsgBox6("ATENÇÃO - Não foi possível exportar para o Excel (verifique a instalação do Excel): " & Err.Description)
         Resume Fim_GridToXcell
         Resume
 
@@ -198,6 +200,9 @@ Err_KIT_PontoWeb_Relatorio_T:
             CR_f77VerificaCadeSocial = False
 
         End If
+
+        pRs.Close()
+        pRs = Nothing
 
     End Function
 
