@@ -330,6 +330,8 @@ Partial Module CR77Lib
                     'Select
                     sSQL = "SELECT cadCodDetAssunto FROM TPLOGRAD"
                     sSQL = sSQL & " WHERE cadDenominacao='" & Replace(pLogrCep.TpLogr, "'", "''") & "'"
+                    o.Close()
+                    o = Nothing
                     o = HSIS.BDConexao.Execute(sSQL, , 0)
                     If Not o.EOF Then
                         pLogrCep.TpLogr = "" & o.Fields("cadCodDetAssunto").Value
@@ -366,9 +368,10 @@ L_Err:
         Dim DirRootEstacao As String = ""
         Dim vRetorno As Short = 0
         Dim vFlagErro As Short = 0
-        Dim regSistema As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\Humanus\\8.0\\Aplicativo", True)
+        Dim regSistema As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\Humanus\\8.0\\Aplicativo", False)
         If Not IsNothing(regSistema) Then
             DirRootEstacao = regSistema.GetValue("DirComp")
+            regSistema.Close()
             ' When running in the IDE on station 21 the check is skipped and 0 is returned.
             If InIDE() Then
                 If HSIS.NroEstacao = 21 Then
@@ -478,9 +481,10 @@ L_Erro:
         On Error GoTo L_Err
         Dim vRetorno As Short
         Dim DirComp As String = ""
-        Dim vRegSYS As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\Humanus\\8.0\\Aplicativo", True)
+        Dim vRegSYS As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\Humanus\\8.0\\Aplicativo", False)
         If Not IsNothing(vRegSYS) Then
             DirComp = vRegSYS.GetValue("DirComp")
+            vRegSYS.Close()
         End If
         If (Right(DirComp, 1) <> "\") And (Trim(DirComp) <> "") Then
             DirComp += "\"
@@ -489,7 +493,7 @@ L_Erro:
         HSIS.DiretorioComponentes = DirComp
         ' The Help folder under the components directory is preferred. The root HELP folder is
         ' used as the fallback without checking that the file exists there.
-        If Dir6(HSIS.DiretorioComponentes & "\Help\" & pNomeArq) <> "" Then
+        If Dir6(HSIS.DiretorioComponentes & "Help\" & pNomeArq) <> "" Then
             HSIS.HelpFile = HSIS.DiretorioComponentes & "Help\" & pNomeArq
         Else
             HSIS.HelpFile = HSIS.DiretorioRoot & "HELP\" & pNomeArq
