@@ -139,7 +139,7 @@ Module CR77LibLogin
          HSIS.UsrNomeNivel = rPerfil.CR_UserNomeNivel
          HSIS.UsrPrivilegioNivel = rPerfil.CR_UserPrivilegioNivel
          HSIS.SysAdmin = rPerfil.CR_SysAdmin
-         If CR_voperainstToolBar = 1 And cUserNome <> "" Then
+         If CR_voperainstToolBar = 1 And cUserNome <> "" And Not pGerenciador Then
              HSIS.NroEstacao = CR_iNroEstacao
              HSIS.PrimeiroLogin = True
          Else
