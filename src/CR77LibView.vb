@@ -26,6 +26,7 @@ Module CR77LibView
      Dim RegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("SOFTWARE\\Humanus\\" + HSIS.VERSAO + "\\UltimaSelecao", True)
      If Not IsNothing(RegKey) Then
          strReg = RegKey.GetValue("Empresa")
+         RegKey.Close()
      End If
 
      Call CR_sCarregaEmpresas(CObj(FMDI).cbEmpresa, HSIS.UsrNome, HSIS.UsrNivel, strReg)
@@ -131,7 +132,7 @@ End Function
      Dim imgfundo As String
      Dim retornocustimiz As Short
      retornocustimiz = oFAD.CR_fGetParamGEF(0, CStr(0), 0, 6, imgfundo)
-     Call CR_s76SetaImgFundo(IIf(Trim(imgfundo) <> "", "_" & imgfundo, ""))
+     Call CR_s76SetaImgFundo(IIf(Trim(imgfundo) <> "", imgfundo, ""))
  End Sub
 
  Public Function CR_s76SetaImgFundo(Optional ByVal pCST As String = "")
@@ -298,7 +299,9 @@ End Function
      startInfo.Arguments = ""
      Dim proc As Integer
 
-     proc = Process.Start(startInfo).Handle
+     Using p As Process = Process.Start(startInfo)
+         proc = p.Handle
+     End Using
 
 
  End Sub
