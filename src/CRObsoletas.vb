@@ -193,7 +193,7 @@ L_Erro:
         If pCbEmp.ListCount = 0 Then Exit Sub
         Dim UltItem As Short
         'Texto
-        If Trim(pCbEmp.Text) = "" Then
+        If Trim(pCodEmp) = "" Then
             Retorno = CR77Lib.oErr.CR_Msg(504, vbCritical, "Assinala Empresa")
         Else
             UltItem = pCbEmp.ListCount - 1
@@ -273,7 +273,7 @@ L_Erro:
 
     End Sub
 
-    Public Sub CR_sCarregaParEmp(ByVal pEmp As String, ByVal pSalDia As Short)
+    Public Sub CR_sCarregaParEmp(ByVal pEmp As String, ByRef pSalDia As Short)
         Dim tbParEmp As ADODB.Recordset
         Dim CmdSql As String = ""
 
@@ -326,7 +326,7 @@ L_Erro:
         Resume L_FimBuscaEmpresas
     End Sub
 
-    Public Function CR_TRN_fGetConceito(ByVal pAprov As String, Optional ByVal pCat As Short = 0) As String
+    Public Function CR_TRN_fGetConceito(ByVal pAprov As String, Optional ByVal pCat As Short = -1) As String
         Dim CmdSql As String = ""
         On Error GoTo L_Erro
 
@@ -334,7 +334,7 @@ L_Erro:
 
         CmdSql = "SELECT * FROM TRN_CONCEITO"
         CmdSql &= " WHERE conCodConceito='" & Replace(pAprov, "'", "''") & "'"
-        If Not VBLibrary.VB6VariantMethods.IsMissing6(pCat) Then CmdSql &= " AND conCategoria=" & pCat
+        If pCat <> -1 Then CmdSql &= " AND conCategoria=" & pCat
         tbConc = CR77LibLogin.HSIS.BDConexao.Execute(CmdSql, , 0)
         If tbConc.EOF Then
             CR_TRN_fGetConceito = ""
@@ -447,6 +447,7 @@ L_Erro:
                 tbCapt.SetValue(pModulo, CType(pModo, String))
                 CR_f76SetModoImpressao = -1
             End If
+            tbCapt.Close()
         End If
     End Function
 
@@ -528,6 +529,7 @@ L_Erro:
             Else
                 CR77Lib.RP_iHeight = CType(rSetup, Short)
             End If
+            tbCapt.Close()
         End If
     End Sub
 
