@@ -133,7 +133,7 @@ Module L_LIB
         Dim sFolder As String
 
         ' Folder constant 0 is CSIDL_DESKTOP, so the log goes to the desktop folder.
-        lRet = SHGetSpecialFolderLocation(VisualBasic6_Support.Screen6.ActiveControl.hWnd, 0, pidl)
+        lRet = SHGetSpecialFolderLocation(0, 0, pidl)
         If lRet = 0 Then
             ' 260 characters is MAX_PATH. The ANSI call writes a null-terminated path, which is
             ' cut at the first null below.
@@ -904,9 +904,9 @@ L194:
                     wOk = False
                     Exit For
                 End If
-                ' A part outside the Short range, such as 40000, makes CShort raise an overflow
-                ' rather than return False, since there is no handler here.
-                If CShort(wVetStr(wPosI)) < 0 Or CShort(wVetStr(wPosI)) > 255 Then
+                ' CDbl takes any numeric part, so a value outside 0 to 255, such as 40000, gives
+                ' False.
+                If CDbl(wVetStr(wPosI)) < 0 Or CDbl(wVetStr(wPosI)) > 255 Then
                     wOk = False
                     Exit For
                 End If
@@ -1154,10 +1154,7 @@ L194:
                         Case 70
                             wRegParam.UsaQuadroBHComp = CShort(wParam.Valor)
                         Case 71
-                            ' Code 71 also sets UsaRateio. The final UsaRateio depends on whether
-                            ' code 25 or code 71 comes later in Parametros.
                             wRegParam.UsaGpsPWEB = CShort(wParam.Valor)
-                            wRegParam.UsaRateio = CShort(wParam.Valor)
                         Case 73
                             wRegParam.PermiteProcFuturo = CShort(wParam.Valor)
                         Case 74
@@ -1248,7 +1245,7 @@ L1:
         If Len6(wData) < 8 Or wData = "" Then
             Exit Function
         End If
-        If Len6(pData) > 8 Then wData = Left(pData, 8)
+        If Len6(wData) > 8 Then wData = Left(wData, 8)
         wDia = Format6(Left(wData, 2), "0#", 0, 0)
         If Not IsNumeric6(wDia) Then GoTo L0
         wMes = Format6(Mid(wData, 3, 2), "0#", 0, 0)
@@ -1631,9 +1628,10 @@ L1:
         rsRec4 = Nothing
 L0:
         Exit Sub
-' Any error abandons the rebuild with no message. Pending batched text is dropped, and the table
+' Any error shows a message and abandons the rebuild. Pending batched text is dropped, and the table
 ' keeps whatever was written so far.
 L1:
+        CR_s77ExibeMsg(Err, "Gera Tabela de Ocorrências")
         Resume L0
 
     End Sub
