@@ -149,7 +149,7 @@ Friend Class MDICustom
 89:         If nQtTent > 6 Then
 90:             iRetCod = 0
 
-91:             TerminateProcess(VisualBasic6_Support.App6.PrevInstance, 0)
+91:             TerminaInstanciaAnterior()
 
                 'Termina com o programa igual apertar X
 93:             If hwnd Then
@@ -251,6 +251,23 @@ Final_Ok:
 
 162:    Unload6(Me)
 
+    End Sub
+
+    ''' <summary>
+    ''' Ends every other process running this same executable file (as App6.PrevInstance counts
+    ''' them). A process that cannot be read or ended is skipped, as TerminateProcess failed quietly.
+    ''' </summary>
+    Private Sub TerminaInstanciaAnterior()
+        Dim oAtual As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess()
+        Dim sExe As String = System.Reflection.Assembly.GetExecutingAssembly().Location
+        For Each oProc As System.Diagnostics.Process In System.Diagnostics.Process.GetProcessesByName(oAtual.ProcessName)
+            If oProc.Id <> oAtual.Id Then
+                Try
+                    If String.Equals(oProc.MainModule.FileName, sExe, StringComparison.OrdinalIgnoreCase) Then oProc.Kill()
+                Catch ex As Exception When TypeOf ex Is System.ComponentModel.Win32Exception OrElse TypeOf ex Is InvalidOperationException
+                End Try
+            End If
+        Next
     End Sub
 
     Private Sub MDIForm_Unload(ByRef Cancel As Short) Handles MyBase.Unload
