@@ -112,6 +112,9 @@ Public Class Simple3Des
         Dim crypt As New Simple3Des(texto)
         Try
             s = crypt.Decifrar(chave)
+            If s = "" AndAlso chave <> crypt.Cifrar("") Then
+                Throw New CryptographicException()
+            End If
                 Return s
         Catch e As CryptographicException
             Forms.MessageBox.Show("A senha informada não pode ser decifrada.", "Aviso", MessageBoxButtons.OK, MessageBoxIcon.Error)
