@@ -134,21 +134,21 @@ Friend Class f77Coleta
 
         stBar.Panels(1).Text = "Iniciando Comunicação..."
 
-        Dim x As Short
+        Dim x As Integer
         Dim oRelogio As Object = Nothing
         Dim Buff As String = ""
         Dim xCancelado As Boolean = False
 
-        Dim defNSRinicio As Short
-        Dim defNSRfim As Short
+        Dim defNSRinicio As Integer
+        Dim defNSRfim As Integer
 
         If opNSR.Value Then
-            defNSRinicio = CShort(Val(txNSRinicio.Text))
-            defNSRfim = CShort(Val(txNSRfim.Text))
+            defNSRinicio = CInt(Val(txNSRinicio.Text))
+            defNSRfim = CInt(Val(txNSRfim.Text))
         Else
             If opData.Value Then
-                defNSRinicio = CShort(Val(txNSRinicio.Text))
-                defNSRfim = CShort(Val(txNSRfim.Text))
+                defNSRinicio = CInt(Val(txNSRinicio.Text))
+                defNSRfim = CInt(Val(txNSRfim.Text))
             End If
         End If
 
@@ -224,15 +224,15 @@ L1:
             DTCompIni = Format6(.DataInicio, "dd/mm/yyyy", 0, 0)
             DTCompFim = Format6(.DataTermino, "dd/mm/yyyy", 0, 0)
 
-            If DTCompListar >= DTCompIni And DTCompListar <= DTCompFim Then
+            If CDate6(DTCompListar) >= CDate6(DTCompIni) And CDate6(DTCompListar) <= CDate6(DTCompFim) Then
                 '-> Ok...
-            ElseIf DTCompListar < DTCompIni Then
+            ElseIf CDate6(DTCompListar) < CDate6(DTCompIni) Then
                 '-> Periodo Anterior
                 fIni = Format6(DateAdd6("m", -1, DTCompListar), "YYYYMM", 0, 0)
                 .Monta(fIni, L_LIB.oRegParam.DiaFechamPonto)
                 DTCompIni = Format6(.DataInicio, "dd/mm/yyyy", 0, 0)
                 DTCompFim = Format6(.DataTermino, "dd/mm/yyyy", 0, 0)
-            ElseIf DTCompListar > DTCompFim Then
+            ElseIf CDate6(DTCompListar) > CDate6(DTCompFim) Then
                 '-> Periodo Posterior
                 fIni = Format6(DateAdd6("m", 1, DTCompListar), "YYYYMM", 0, 0)
                 .Monta(fIni, L_LIB.oRegParam.DiaFechamPonto)
@@ -285,11 +285,11 @@ L1:
             .NroFabricaREP = String6(17, " ")
             ' Competencia is worked out again for the record itself. A date before the period
             ' start goes to the prior month, and one after the end goes to the following month.
-            If .DataMarcacao >= DTCompIni And .DataMarcacao <= DTCompFim Then
+            If CDate6(.DataMarcacao) >= CDate6(DTCompIni) And CDate6(.DataMarcacao) <= CDate6(DTCompFim) Then
                 '--> OK 2009/06
-            ElseIf .DataMarcacao < DTCompIni Then
+            ElseIf CDate6(.DataMarcacao) < CDate6(DTCompIni) Then
                 .Competencia = Format6(DateAdd6("m", -1, .DataMarcacao), "YYYYMM", 0, 0)
-            ElseIf .DataMarcacao > DTCompFim Then
+            ElseIf CDate6(.DataMarcacao) > CDate6(DTCompFim) Then
                 .Competencia = Format6(DateAdd6("m", 1, .DataMarcacao), "YYYYMM", 0, 0)
             End If
             .HoraMarcacao = HR
@@ -310,7 +310,9 @@ L0:
 ' False.
 L1:
         CR77Lib.CR_s77ExibeMsg(Err(), "Importação")
-        oGerRes.CR_GravaTexto("*  NSR: " & VB.Left(xAux, 9) & ", PIS: " & xPIS & ", DataMarcacao: " & DT & ", Hora: " & HR)
+        If Not oGerRes Is Nothing Then
+            oGerRes.CR_GravaTexto("*  NSR: " & VB.Left(xAux, 9) & ", PIS: " & xPIS & ", DataMarcacao: " & DT & ", Hora: " & HR)
+        End If
         Resume L0
         Resume
 
