@@ -35,13 +35,14 @@ Partial Class f77Importacao
     Private Buff As String = ""
     Private oAFDMgr As New o77AFDGerenciador
     ''' <summary>
-    ''' One entry per imported punch: the person, the day index within the period and the punch
-    ''' date. The entries drive the CPA_PROC_PENDENTE rows.
+    ''' One entry per imported punch: the person, the competence, the day index within that
+    ''' competence's period and the punch date. The entries drive the CPA_PROC_PENDENTE rows.
     ''' </summary>
     Friend Structure TD_DiasProc
         Dim Codpes As Integer
         Dim Indice As Short
         Dim Data As String
+        Dim Competencia As Integer
     End Structure
     Private Declare Function MultiByteToWideChar Lib "kernel32" (ByVal CodePage As Integer, ByVal dwFlags As Integer, ByVal lpMultiByteStr As Integer, ByVal cchMultiByte As Integer, ByVal lpWideCharStr As Integer, ByVal cchWideChar As Integer) As Integer
     Private Declare Function SetTimer Lib "user32" (ByVal hWnd As Integer, ByVal nIDEvent As Integer, ByVal uElapse As Integer, ByVal lpTimerFunc As Integer) As Integer
@@ -134,8 +135,8 @@ L1:
 
     ''' <summary>
     ''' Rewrites the file in place as decoded text when it looks UTF-8 encoded. That is when it
-    ''' starts with one of the marks below, or when some byte above 128 is followed by another above
-    ''' 128. A file with no byte above 128 is left untouched.
+    ''' starts with one of the marks below, or when some byte of 192 or more is followed by one from
+    ''' 128 to 191. A file with no byte above 128 is left untouched.
     ''' </summary>
     Sub ConvertUTF8File(ByRef sUTF8File As String)
 1:      On Error GoTo L1
@@ -166,16 +167,22 @@ L1:
 46:         FileGet6(iFile, byBuf, -1, False, False)
 47:         FileClose6(iFile)
 50:         If Not bUnicode Then
-51:             For i = 0 To UBound6(byBuf, 1)
-52:                 If byBuf(i) > 128 Then
-53:                     If byBuf(i + 1) > 128 Then
+51:             For i = 0 To UBound6(byBuf, 1) - 1
+52:                 If byBuf(i) >= 192 Then
+53:                     If byBuf(i + 1) >= 128 And byBuf(i + 1) < 192 Then
 54:                         bUtf8 = True
                         End If
                     End If
                 Next i
             End If
 60:         If bUtf8 Then
-61:             sText = sUTF8ToUni(byBuf)
+                If b1 = 255 And b2 = 254 Then
+                    sText = System.Text.Encoding.Unicode.GetString(byBuf)
+                ElseIf b1 = 254 And b2 = 255 Then
+                    sText = System.Text.Encoding.BigEndianUnicode.GetString(byBuf)
+                Else
+61:                 sText = sUTF8ToUni(byBuf)
+                End If
                 ' The character decoded from the byte order mark is dropped before the file is
                 ' rewritten.
                 If bUnicode Then
@@ -457,6 +464,7 @@ Trata_Erro:
 10010:  Dim Pes As New o77CadPessoa
 10015:  Dim Pessoa As o77Pessoa
 10020:  Dim Peri As New PontoImpAFD.o77Periodo
+        Dim PeriDia As New PontoImpAFD.o77Periodo
 10025:  Dim Horario As New PontoImpAFD.o77CadHorario
 10030:  Dim afdTR1 As New PontoImpAFD.o77AFDTR1
 10035:  Dim afdTR2 As New PontoImpAFD.o77AFDTR2
@@ -498,6 +506,7 @@ Trata_Erro:
         Dim teste As String
         Dim CodPessoaOld As Long
         Dim IndicePessoaOld As Short
+        Dim CompetenciaOld As Integer
 
         'Converte caso esteja em UTF8
 
@@ -521,12 +530,20 @@ Trata_Erro:
         ' rejected and the function returns False.
         If Val(CR_f77FormataData(Mid(saQuivo, 205, 8))) Then
         Else
-            MsgBox6("Data Inválida no arquivo! Verifique.")
+            If InStr(Trim(UCase(gsCommand)), "/S") > 0 Or InStr(Trim(UCase(gsCommand)), "\S") > 0 Then
+                gravaLog("Data Inválida no arquivo! Verifique.")
+            Else
+                MsgBox6("Data Inválida no arquivo! Verifique.")
+            End If
             Exit Function
         End If
 
         If InStr(1, CompM, "/") = 0 Then
-            MsgBox6("Data Inválida no arquivo! Verifique.")
+            If InStr(Trim(UCase(gsCommand)), "/S") > 0 Or InStr(Trim(UCase(gsCommand)), "\S") > 0 Then
+                gravaLog("Data Inválida no arquivo! Verifique.")
+            Else
+                MsgBox6("Data Inválida no arquivo! Verifique.")
+            End If
             Exit Function
         End If
 
@@ -687,9 +704,11 @@ Trata_Erro:
                         End With
 10840:                  oAFDMgr.AFDGravaTR3(afdTR3)
 10845:                  diaProc.Codpes = Pessoa.CodPessoa
-                        ' Index of the punch day within the period built from the header
+                        ' Index of the punch day within the period built from the punch
                         ' competence.
-                        diaProc.Indice = Peri.GetIndice(Data)
+                        PeriDia.Monta(afdTR3.Competencia, oRegParam.DiaFechamPonto)
+                        diaProc.Indice = PeriDia.GetIndice(Data)
+                        diaProc.Competencia = afdTR3.Competencia
                         diaProc.Data = Data
                         pessoas.Add(diaProc)
 
@@ -711,19 +730,21 @@ L1:
         If pessoas.Count > 0 Then
             For index As Integer = 0 To pessoas.Count - 1
                 diaProc = pessoas(index)
-                If CodPessoaOld <> diaProc.Codpes Or IndicePessoaOld <> diaProc.Indice Then
+                If CodPessoaOld <> diaProc.Codpes Or IndicePessoaOld <> diaProc.Indice Or CompetenciaOld <> diaProc.Competencia Then
                     CodPessoaOld = diaProc.Codpes
                     IndicePessoaOld = diaProc.Indice
-                    ' There is one lookup for each change of person or day index, so consecutive
-                    ' punches of the same person on the same index share it. The select stops
-                    ' repeats that are not consecutive from inserting a second row. The competence
-                    ' is the one that the last punch read left on afdTR3.
-                    Sql = String.Format("Select indice FROM CPA_PROC_PENDENTE WHERE CodPessoa = {0} And Competencia = {1} And Indice = {2}", diaProc.Codpes, afdTR3.Competencia, diaProc.Indice)
+                    CompetenciaOld = diaProc.Competencia
+                    ' There is one lookup for each change of person, competence or day index, so
+                    ' consecutive punches of the same person on the same index share it. The select
+                    ' stops repeats that are not consecutive from inserting a second row. The
+                    ' competence is the one stored with each punch.
+                    Sql = String.Format("Select indice FROM CPA_PROC_PENDENTE WHERE CodPessoa = {0} And Competencia = {1} And Indice = {2}", diaProc.Codpes, diaProc.Competencia, diaProc.Indice)
                     Prc = HSIS.bdconexao.Execute(Sql, , 0)
                     If Prc.EOF Then
-                        Sql = String.Format("INSERT INTO CPA_PROC_PENDENTE (Competencia, CodPessoa, Indice, DiaPendente, Origem) VALUES ({0}, {1},{2}, {3}, 3)", afdTR3.Competencia, diaProc.Codpes, diaProc.Indice, CR77Lib.oLib.CR_fFormatData(diaProc.Data, HSIS.BDClasse))
+                        Sql = String.Format("INSERT INTO CPA_PROC_PENDENTE (Competencia, CodPessoa, Indice, DiaPendente, Origem) VALUES ({0}, {1},{2}, {3}, 3)", diaProc.Competencia, diaProc.Codpes, diaProc.Indice, CR77Lib.oLib.CR_fFormatData(diaProc.Data, HSIS.BDClasse))
                         HSIS.bdconexao.Execute(Sql)
                     End If
+                    Prc.Close()
                 End If
             Next
         End If
@@ -891,7 +912,7 @@ L5:
         ' /f replaces an existing task of the same name.
         sCmd = "schtasks /create /TN ""Humanus\ImportaAFD"" /TR ""'" & pCaminho & "' /S"" /SC MINUTE /rl HIGHEST /MO " & pIntervalo & " /st " & pHoraInicial & " /f /sd " & pDataInicial & " "
         Shell(sCmd, AppWinStyle.MinimizedFocus)
-        Shell("schtasks /query /tn ""Humanus\ImportaAFD"" /v /fo LIST >> log.txt", AppWinStyle.MinimizedFocus)
+        Shell("cmd /c schtasks /query /tn ""Humanus\ImportaAFD"" /v /fo LIST >> log.txt", AppWinStyle.MinimizedFocus)
 
         Exit Sub
 

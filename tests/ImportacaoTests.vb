@@ -85,6 +85,8 @@ Public Class ImportacaoTests
         Assert.Equal({CObj(New Date(2024, 1, 18)), 202401}, competencias(0))
         Assert.Equal({CObj(New Date(2024, 1, 25)), 202402}, competencias(1))
         Assert.Equal({CObj(New Date(2024, 2, 22)), 202403}, competencias(2))
+        ' Each pending day takes its punch's competence and its index within that period.
+        Assert.Equal({"202401:29", "202402:5", "202403:2"}, Banco.Linhas("SELECT Competencia, Indice FROM CPA_PROC_PENDENTE ORDER BY Competencia").Select(Function(l) l(0) & ":" & l(1)))
     End Sub
 
     <Fact>
@@ -110,14 +112,17 @@ Public Class ImportacaoTests
         Dim utf8 As New UTF8Encoding(True)
         File.WriteAllText(Path.Combine(pasta, "a_utf8.txt"),
                           Afd.Arquivo(Afd.Marcacao(1, "05022024", "0800", "12345678901")).Replace("CONSTRUCAO", "CONSTRUÇÃO"), utf8)
-        ' A Latin-1 file whose accented letters stand side by side takes the same path.
+        ' A Latin-1 file whose accented letters stand side by side is not taken for UTF-8.
         File.WriteAllText(Path.Combine(pasta, "b_latin1.txt"),
                           Afd.Arquivo(Afd.Marcacao(1, "05032024", "0800", "10987654321")).Replace("CONSTRUCAO", "CONSTRUÇÃO"), Encoding.GetEncoding("iso-8859-1"))
+        File.WriteAllText(Path.Combine(pasta, "c_utf16.txt"),
+                          Afd.Arquivo(Afd.Marcacao(1, "05042024", "0800", "10987654321")).Replace("CONSTRUCAO", "CONSTRUÇÃO"), Encoding.Unicode)
 
         Dim resultado = Importar(pasta)
 
-        Assert.Equal({"Importação por AFD em: ", "Registros importados do arquivo a_utf8.txt", "Registros importados do arquivo b_latin1.txt", "Processo concluído"}, resultado.Log)
-        Assert.Equal("CONSTRUÇÃO ALFA LTDA", Banco.Linhas("SELECT RazaoSocial FROM CPA_AFD_TR1 WHERE Competencia = 202402")(0)(0))
+        Assert.Equal({"Importação por AFD em: ", "Registros importados do arquivo a_utf8.txt", "Registros importados do arquivo b_latin1.txt", "Registros importados do arquivo c_utf16.txt", "Processo concluído"}, resultado.Log)
+        Assert.Equal({"CONSTRUÇÃO ALFA LTDA", "CONSTRUÇÃO ALFA LTDA", "CONSTRUÇÃO ALFA LTDA"}, Banco.Linhas("SELECT RazaoSocial FROM CPA_AFD_TR1 ORDER BY Competencia").Select(Function(l) CStr(l(0))))
+        Assert.Equal(1, Banco.Contar("SELECT COUNT(*) FROM CPA_AFD_TR3 WHERE NroPIS = '10987654321' AND DataMarcacao = '2024-04-05'"))
         Assert.Equal(1, Banco.Contar("SELECT COUNT(*) FROM CPA_AFD_TR3 WHERE NroPIS = '12345678901' AND DataMarcacao = '2024-02-05'"))
         Assert.Equal(1, Banco.Contar("SELECT COUNT(*) FROM CPA_AFD_TR3 WHERE NroPIS = '10987654321' AND DataMarcacao = '2024-03-05'"))
     End Sub
@@ -214,11 +219,15 @@ Public Class ImportacaoTests
 
     <Fact>
     Public Sub Agendamento_RegistraATarefaNoAgendador()
-        Dim agendador As String = Path.GetFullPath(Path.Combine(Programa.PastaPrograma, "..", "..", "..", "..", "stubs", "schtasks", "bin",
-                                                                 Path.GetFileName(Path.GetDirectoryName(Programa.PastaPrograma)), "net48"))
+        Dim stubs As String = Path.GetFullPath(Path.Combine(Programa.PastaPrograma, "..", "..", "..", "..", "stubs"))
+        Dim saida As String = Path.Combine("bin", Path.GetFileName(Path.GetDirectoryName(Programa.PastaPrograma)), "net48")
+        Dim agendador As String = Path.Combine(stubs, "schtasks", saida)
         Dim tarefas As String = Path.Combine(agendador, "tarefas")
         If File.Exists(tarefas) Then File.Delete(tarefas)
-        Environment.SetEnvironmentVariable("PATH", agendador & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        ' The task's listing is appended to log.txt through the command interpreter.
+        Dim registro As String = Path.Combine(Environment.CurrentDirectory, "log.txt")
+        If File.Exists(registro) Then File.Delete(registro)
+        Environment.SetEnvironmentVariable("PATH", agendador & Path.PathSeparator & Path.Combine(stubs, "cmd", saida) & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
         Dim campos As String = ""
 
         Programa.NaJanelaPrincipal(
@@ -235,6 +244,7 @@ Public Class ImportacaoTests
                                            tela.Command1.PerformClick()
                                        End Sub) _
                  .Esperar("a tarefa", Function() File.Exists(tarefas)) _
+                 .Esperar("a listagem da tarefa", Function() File.Exists(registro) AndAlso File.ReadAllText(registro).Contains("Task To Run:")) _
                  .Fazer("cancelar", Sub()
                                         Dim tela As f77Importacao = Roteiro.Aberta(Of f77Importacao)()
                                         tela.Command2.PerformClick()
@@ -248,6 +258,7 @@ Public Class ImportacaoTests
         Assert.EndsWith("\ImportaAFD", tarefa(0))
         Assert.StartsWith("/create /TN " & tarefa(0) & " /TR ""'", tarefa(1))
         Assert.EndsWith("PontoImpAFD.exe' /S"" /SC MINUTE /rl HIGHEST /MO 15 /st 07:30:00 /f /sd 20/03/2024", tarefa(1))
+        Assert.Contains("TaskName:      " & tarefa(0), File.ReadAllText(registro))
     End Sub
 
     <Fact>
