@@ -21,7 +21,7 @@ Partial Friend Class f77InfoSessao
         On Error GoTo vErro
 
         Dim sCmd As String = ""
-        Dim oRs As ADODB.Recordset
+        Dim oRs As ADODB.Recordset = Nothing
         Dim iLinha, I, vQuant As Integer
 
         Dim vArrTemp, vArrAcessos As Object
@@ -75,6 +75,7 @@ Partial Friend Class f77InfoSessao
             vQuant = vQuant + 1
             oRs.MoveNext()
         Loop
+        oRs.Close()
 
         '----------------------
         'Guardando a primeira
@@ -161,6 +162,7 @@ vErro:
         ' A failure here skips the licence check; the message is shown and the routine returns
         ' normally.
         VB6Methods.MsgBox6(Err.Description, MsgBoxStyle.OkOnly, Nothing)
+        If Not oRs Is Nothing AndAlso oRs.State = ADODB.ObjectStateEnum.adStateOpen Then oRs.Close()
         Me.MousePointer = VBLibrary.VBRUN.MousePointerConstants.vbDefault
 
     End Sub
@@ -458,7 +460,7 @@ TrataErro:
             vIndice = VB6FileMethods.FreeFile6(0)
             ' Always saves to DiretorioTemp, even when the note was loaded from DiretorioRoot.
             VB6FileMethods.FileOpen6(vIndice, HSIS.DiretorioTemp & "Suporte.txt", OpenMode.Output, OpenAccess.Default, OpenShare.Default, -1)
-            VB6FileMethods.FilePrintLine6(vIndice, txDados.Text)
+            VB6FileMethods.FilePrintLine6(vIndice, If(txDados.Text.EndsWith(vbNewLine), VB.Left(txDados.Text, Len(txDados.Text) - Len(vbNewLine)), txDados.Text))
         End If
 
 lblSai:

@@ -61,6 +61,16 @@ Namespace ADODB
         End Property
 
         ''' <summary>
+        ''' adStateOpen (1) while open, adStateClosed (0) once closed.
+        ''' </summary>
+        Public ReadOnly Property State() As Integer
+            Get
+                If mIsOpen Then Return ObjectStateEnum.adStateOpen
+                Return ObjectStateEnum.adStateClosed
+            End Get
+        End Property
+
+        ''' <summary>
         ''' True when there is no current row: past the last one, or no rows at all.
         ''' </summary>
         Public ReadOnly Property EOF() As Boolean
