@@ -186,6 +186,7 @@ Friend Class o77AFDGerenciador
             End If
         End With
         '
+        dSet.Close()
         dSet = Nothing
         '
     End Sub
@@ -522,6 +523,11 @@ TrataErro:
                "  WHERE P.CodPessoa=pfiCodPessoa"
         tSQL = tSQL & "  AND P.Cracha = '" & Replace(pCracha, "'", "''") & "'"
         dSet = CR77LibLogin.HSIS.BDConexao.Execute(tSQL)
+        If dSet.EOF Then
+            dSet.Close()
+            BuscaMarcacoes = ATR3s
+            Exit Function
+        End If
         tPIS = dSet.Fields("pfiPISNumeroDigito").Value
         '
         tSQL = "SELECT * FROM CPA_AFD_TR3"
@@ -603,6 +609,11 @@ TrataErro:
                "  WHERE P.CodPessoa=pfiCodPessoa"
         tSQL = tSQL & "  AND P.Cracha = '" & Replace(pCracha, "'", "''") & "'"
         dSet = CR77LibLogin.HSIS.BDConexao.Execute(tSQL)
+        If dSet.EOF Then
+            dSet.Close()
+            BuscaMarcacoesPendentes = ATR3s
+            Exit Function
+        End If
         tPIS = dSet.Fields("pfiPISNumeroDigito").Value
         '
         tSQL = "SELECT * FROM WEB_CPA_AFD_TR3"
@@ -938,7 +949,7 @@ TrataErro:
                 dSet = mCnx.Execute(.CR_SQLGerado)
             Else
                 MsgBox6(tSQL, MsgBoxStyle.OkOnly, Nothing)
-                Exit Sub
+                Err.Raise(1019, ctObj & "AFDTGravaTR2", .CR_MsgErro & vbCrLf & .CR_SQLGerado, ctErr)
             End If
         End With
         '
@@ -973,6 +984,7 @@ TrataErro:
                 mCnx.Execute(.CR_SQLGerado, , -1)
             Else
                 MsgBox6(tSQL, MsgBoxStyle.OkOnly, Nothing)
+                Err.Raise(1019, ctObj & "AFDTGravaTR2", .CR_MsgErro & vbCrLf & .CR_SQLGerado, ctErr)
             End If
         End With
         '
@@ -1998,6 +2010,7 @@ TrataErro:
                 End If
             End With
             aX = 0
+            oTR3 = New o77ACJEFTR3
             '
             If Not dSetAC.EOF Then
                 'APENAS LINHA
