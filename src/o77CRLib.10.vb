@@ -521,6 +521,8 @@ Fechar:
         Sql = "SELECT * FROM RES_PROC_SELETIVO"
         Sql = Sql & " WHERE pslCodProcSeletivo = '" & Replace(CodProcSeletivo, "'", "''") & "'"
 
+        ADODBSet.Close()
+        ADODBSet = Nothing
         ADODBSet = HSIS.BDConexao.Execute(Sql, , 0)
         If ADODBSet.EOF = True Then
             GoTo Fechar
@@ -751,6 +753,8 @@ Fechar:
                 ' The dotted prefix is built only when "SP" appears after the fourth character.
                 If Ind > 4 Then
                     Tsp = Left(Versao, 1) & "." & Mid(Versao, 2, 1) & "." & Mid(Versao, 3, 2)
+                Else
+                    Tsp = ""
                 End If
 
                 Tsp = Tsp & "(" & Mid(Versao, Ind) & ") - " & DataExata
