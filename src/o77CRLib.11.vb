@@ -57,7 +57,7 @@ ErrorHandler:
         pRs = HSIS.BDConexao.Execute(mQuery)
 
         If Not pRs.EOF Then
-            If Not IsDBNull(pRs.Fields("tppCodAgrupMatr").Value) Then
+            If Not IsDBNull(pRs.Fields("tppESTipoVinculo").Value) Then
                 ' Prefixing "0" makes a null field convert to 0. For example, a field value of 3
                 ' gives "03", which converts to 3, and DBNull gives "0", which converts to 0.
                 vCod = 0 & pRs.Fields("tppESTipoVinculo").Value
@@ -108,6 +108,8 @@ ErrorHandler:
         ' The process code is text, so it is quoted and escaped. pCodPessoa above is an Integer,
         ' so it is concatenated directly.
         mQuery = mQuery & " WHERE pslCodProcSeletivo = '" & CR_f77SqlTexto(mProc) & "'"
+        pRs.Close()
+        pRs = Nothing
         pRs = HSIS.BDConexao.Execute(mQuery)
         If pRs.EOF Then
             GoTo [Finally]
