@@ -363,7 +363,7 @@ CR_Err:
 
         CR_f77GetInfoTabelaSalarial = ""
 
-        sSQL = "SELECT CES_TABSAL_VIGENCIA.CodTabela"
+        sSQL = "SELECT CES_TABSAL_VIGENCIA.*"
 
         sSQL = sSQL & " FROM "
         sSQL = sSQL & "CES_CLASSE_CARGO, CES_TABSAL_VIGENCIA"
@@ -489,6 +489,9 @@ CR_Exit:
 
 CR_Err:
 
+        Dim iRetorno As Short
+
+        iRetorno = oErr.CR_TrataErros(Err.Number, Err.Description, 0, "Func: CR_f77GetListaNegra")
         ' An error also returns False, the same as "not found".
         CR_f77GetListaNegra = False
         Resume CR_Exit
