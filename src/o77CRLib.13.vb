@@ -77,8 +77,8 @@ Partial Friend Class o77CRLib
 			wSQL = wSQL & " '" & Replace(pEvento, "'", "''") & "', "
 			wSQL = wSQL & CStr(wGrupoEvento) & ", "
 			wSQL = wSQL & " 'ID" & CStr(pTpInscr) & Replace(wNrInscr, "'", "''") & wDtEvento & wHrEvento & VBLibrary.VB6Methods.Format6(vNrSeql, "00000", 0, 0) & "') "
+			CR77LibLogin.HSIS.BDConexao.Execute(wSQL)
 		End If
-		CR77LibLogin.HSIS.BDConexao.Execute(wSQL)
 
 		' The identifier is "ID", the registration type, the 14-character number, the date as
 		' yyyymmdd, the time as hhmmss and a five-digit sequence. With a one-digit type it is
