@@ -470,6 +470,9 @@ Erro:
         End If
 
 Resume_Exit:
+        If Not oRs Is Nothing Then
+            oRs.Close()
+        End If
         oRs = Nothing
 
         Exit Function
@@ -616,6 +619,10 @@ Erro:
         End If
         sSql = sSql & ")"
 
+        If Not rs Is Nothing Then
+            rs.Close()
+        End If
+        rs = Nothing
         rs = CR77LibLogin.HSIS.BDConexao.Execute(sSql)
 
         If rs.EOF Then
