@@ -68,6 +68,8 @@ Partial Friend Class o77CRLib
                 If r77!sitCodSituacao = "3" Then 'Verificar periodo de Aviso
                     bSql = "SELECT  * FROM SELECAO_RESCISAO WHERE "
                     bSql = bSql & " rscCodPessoa=" & CStr(pCodPessoa)
+                    If Not rRes Is Nothing Then rRes.Close()
+                    rRes = Nothing
                     rRes = CR77LibLogin.HSIS.BDConexao.Execute(bSql, , 0)
                     If rRes.EOF Then 'Situacao de desligado porem sem emissao de Liquido ou emissao de calculos provisórios
                         pDtIniReal = ""
@@ -242,6 +244,8 @@ CR_f77BuscaSecretaria_Erro:
             If Not IsDBNull(r77!pfuTipoContrato) Then
                 bSql = "SELECT cadCodTipoContrTRCT FROM TIPCONTR "
                 bSql = bSql & " WHERE cadCodDetAssunto = '" & Replace(CStr(r77!pfuTipoContrato), "'", "''") & "'"
+                r77.Close()
+                r77 = Nothing
                 r77 = CR77LibLogin.HSIS.BDConexao.Execute(bSql, , 0)
                 If IsDBNull(r77!cadCodTipoContrTRCT) Then
                     CR_f77GetTipoContrTRCT = ""
