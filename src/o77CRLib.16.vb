@@ -455,6 +455,7 @@ Trata_Erro:
             pObjeto = ""
         End If
 
+        rs.Close()
         rs = Nothing
         Exit Function
 Trata_Erro:
