@@ -65,6 +65,7 @@ Partial Friend Class o77CRLib
 				.MoveNext()
 			Loop 
 		End With
+		Call wrr.Close()
 		wrr = Nothing
 		Exit Sub
 		
@@ -136,6 +137,7 @@ L1:
 				.MoveNext()
 			Loop 
 		End With
+		Call wrr.Close()
 		wrr = Nothing
 		Exit Sub
 		
@@ -288,7 +290,7 @@ L2:
 			End If
 		End With
 		
-		CR_f77SalvaEntradaModulo = False
+		CR_f77SalvaEntradaModulo = True
 		
 L1: 
 		'-- Finaliza Objetos
@@ -503,6 +505,8 @@ L1:
 			' Checks who holds this vacancy most recently, whoever that is. If the newest occupant
 			' is someone else, or no row is found, the caller gets 0 rather than a vacancy another
 			' person now holds.
+			Call wrr.Close()
+			wrr = Nothing
 			wrr = HSIS.BDConexao.Execute(wvSql, , 0)
 			If Not wrr.EOF Then
 				'caso esteja ocupada por outra pessoa zera a vaga para nao dar mensagem de erro
