@@ -600,6 +600,8 @@ Trata_Erro:
 					vDiasAtestados = vDiasAtestadoAtual
 					pTipoRetorno = 0
 					' *** Executa o SQL pela segunda vez em Afastamentos
+					rcBusca.Close()
+					rcBusca = Nothing
 					rcBusca = CR77LibLogin.HSIS.BDConexao.Execute(sSql,  , 0)
 					If rcBusca.EOF Then
 						vResult = False
@@ -607,6 +609,10 @@ Trata_Erro:
 						' *** Existe um atestado nos últimos 60 dias
 						Do While Not rcBusca.EOF
 							vReserva = "" & rcBusca.Fields("hafReserva").Value
+							If Not IsDate6(rcBusca.Fields("hafDataRetorno").Value) Then
+								vDiasAtestados = 999
+								Exit Do
+							End If
 							vDiasAtestadoAtual = CShort(DateDiff6("d", rcBusca.Fields("hafDataInicioAfast").Value, rcBusca.Fields("hafDataRetorno").Value) + 1)
 							vDiasAtestados = vDiasAtestados + vDiasAtestadoAtual
 							rcBusca.MoveNext()
