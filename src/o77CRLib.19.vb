@@ -157,6 +157,10 @@ error_:
         End If
 
 libera_ptr:
+        If Not oRs Is Nothing Then
+            oRs.Close()
+        End If
+
         oRs = Nothing
         Exit Function
 
@@ -431,6 +435,8 @@ error_:
                     Dim nMinIni As Short
                     Dim nWarnings As Short
                     nWarnings = 0
+                    Dim mHoraSalva As String
+                    mHoraSalva = mHoraAtual
 
                     ' Counts the minutes left until the restriction starts, one per pass, and
                     ' stops at 6. Example: at 0958 with a start of 1000 the loop runs twice and
@@ -459,11 +465,12 @@ error_:
                             Exit While
                         End If
 
-                        ' mHoraAtual is advanced here and is never reset, so later rows of this
-                        ' recordset are compared with the advanced time.
+                        ' mHoraAtual is advanced here and is restored after this loop, so later
+                        ' rows of this recordset are compared with the current time.
                         mHoraAtual = Right("0" & nHoraIni, 2) & Right("0" & nMinIni, 2)
 
                     End While
+                    mHoraAtual = mHoraSalva
 
                     ' A warning is shown only when the restriction starts within 5 minutes, and
                     ' only when pProcGeracaoAtivo is 0.
@@ -637,6 +644,8 @@ error_:
                 GoTo libera_ptr
             End If
 
+            oRs.Close()
+            oRs = Nothing
             mQuery = "SELECT * FROM ESO_REG_PRELIMINAR"
             mQuery = mQuery & " WHERE CodEmpresa = '" & Replace(pCodEmpresa, "'", "''") & "'"
             mQuery = mQuery & " AND matriculaESocial = '" & Replace(pMatrESocial, "'", "''") & "'"
