@@ -368,6 +368,7 @@ CR_0Exit:
         Exit Function
 CR_0Err:
         CR_0 = CR77Lib.oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Verifica Vinculação Geral Benefício/Cargo", 0)
+        CR_f76GetBenefGeralVincCargo = False
         Resume CR_0Exit
 
     End Function
@@ -577,6 +578,9 @@ CR_0Err:
             End If
         End If
 CR_0Exit:
+        If Not lAdo Is Nothing Then
+            lAdo.Close()
+        End If
         lAdo = Nothing
         Exit Function
 
@@ -619,6 +623,8 @@ CR_0Err:
             lSql = "SELECT * FROM BANCO_AGRUPAMENTO"
             lSql = lSql & " WHERE "
             lSql = lSql & " bcaCodAgrup =" & pCodGrupoBanco
+            lAdo.Close()
+            lAdo = Nothing
             lAdo = CR77LibLogin.HSIS.BDConexao.Execute(lSql)
             ' pNomeGrupoBanco stays "" when the group has no BANCO_AGRUPAMENTO row, even though
             ' the result is 1 or 2.
