@@ -778,7 +778,7 @@ Erro_SelectPes:
 		
         rsRub = CR77LibLogin.ZENTATRA.BDConexao.Execute(strSQL, , 0)
 
-        If rsRub.EOF = False Then
+        If Not rsRub Is Nothing AndAlso rsRub.EOF = False Then
             CR_fExisteRubrica = True
         End If
 
