@@ -21,8 +21,9 @@ Partial Friend Class o77CRLib
         vSql = vSql & " AND rubCodigoRubrica = " & CStr(pRubCod)
         vSql = vSql & " AND rubTipo = '" & VB.Replace(pTipo, "'", "''") & "'"
         Rec = HSIS.BDConexao.Execute(vSql)
-        If Rec.EOF = False Then
-            CR_fExisteRubricaTipo = True
+        CR_fExisteRubricaTipo = (Rec.EOF = False)
+        If Not Rec Is Nothing Then
+            Rec.Close()
         End If
         Rec = Nothing
     End Function
@@ -54,7 +55,6 @@ Partial Friend Class o77CRLib
             CR_fFinVerifFeriado = False
         End If
 
-        CR_fFinVerifFeriado = True
 L_0:
         If Not rec Is Nothing Then
             rec.Close()
@@ -112,7 +112,7 @@ l_laco:
         ' Merges two records only when type 07 is followed by 02, or 08 by 03, and the next one
         ' starts the day after the current return date. Otherwise the pending record is written
         ' and the next one is read.
-        If Not ((ProxAfast.Fields("hafTipoAfastamento").Value = "02" And W_TipoAfast = "07" And VB6VariantMethods.DateAdd6("d", -1, ProxAfast.Fields("hafDataInicioAfast").Value) = CDate(W_DataRet)) Or (ProxAfast.Fields("hafTipoAfastamento").Value = "03" And W_TipoAfast = "08" And VB6VariantMethods.DateAdd6("d", -1, ProxAfast.Fields("hafDataInicioAfast").Value) = CDate(W_DataRet))) Then GoTo l_distinct
+        If Not (W_DataRet <> "" AndAlso ((ProxAfast.Fields("hafTipoAfastamento").Value = "02" And W_TipoAfast = "07" And VB6VariantMethods.DateAdd6("d", -1, ProxAfast.Fields("hafDataInicioAfast").Value) = CDate(W_DataRet)) Or (ProxAfast.Fields("hafTipoAfastamento").Value = "03" And W_TipoAfast = "08" And VB6VariantMethods.DateAdd6("d", -1, ProxAfast.Fields("hafDataInicioAfast").Value) = CDate(W_DataRet)))) Then GoTo l_distinct
 
         vStack.Push(2)
         GoTo l_NotDistinct
@@ -499,7 +499,7 @@ L_1:
         If Not IsDBNull(rSql.Fields("pfiNroCamisa").Value) Then NroCamisa = rSql.Fields("pfiNroCamisa").Value
         If Not IsDBNull(rSql.Fields("pfiFumante").Value) Then Fumante = rSql.Fields("pfiFumante").Value
         If Not IsDBNull(rSql.Fields("pfiTipoDeficiencia").Value) Then TipoDeficiencia = rSql.Fields("pfiTipoDeficiencia").Value
-        CR_fGetCamFumTpDef = False
+        CR_fGetCamFumTpDef = True
         GoTo L_0
 L_1:
 L_0:
@@ -528,6 +528,7 @@ L_2:
 
         ' The field type lookup failed, so nothing is read and the content stays empty.
         If W_Err = -1 Then
+            CR_fGetCampoUsuario = -1
             Exit Function
         End If
 
