@@ -18,6 +18,7 @@ Partial Friend Class o77CRLib
 		pCodFGTS = ""
 		pCodRAIS = ""
 		pCodCAGED = ""
+		pCodESocial = ""
 		
 		vSql = "SELECT * FROM TIPO_MOVIMENTACAO "
 		' Each apostrophe is doubled so pCod stays inside the SQL literal, e.g. O'B becomes
@@ -346,6 +347,7 @@ Trata_Erro:
 		If Not vRs.EOF Then
 			pCodAssuntoRet = vRs("cadCodDetAssunto").Value
 			pDenominacaoRet = vRs("cadDenominacao").Value
+			CR_fGetDescrCaracPadrao = True
 		End If
 		
 Sai: 
