@@ -126,7 +126,7 @@ TrataErro:
         'Veriticando se a pessoa existe em PESSOA_FUNC
         rsPesEmp = HSIS.BDConexao.Execute(sSQL)
 
-        If rsPesEmp.EOF Then Exit Function
+        If rsPesEmp.EOF Then GoTo FimProc
 
         sSQL = "SELECT * FROM PARAMETRO_FERIAS"
         sSQL = sSQL & " WHERE (pfrNroParametro= 14  Or pfrNroParametro= 15"
@@ -140,7 +140,7 @@ TrataErro:
 
         ' Without parameter rows the result stays False. The same happens when parameter 14 is
         ' absent, since rule 1 is required.
-        If rsRetHeader.EOF Then Exit Function
+        If rsRetHeader.EOF Then GoTo FimProc
 
         Do While Not rsRetHeader.EOF
 
@@ -149,21 +149,21 @@ TrataErro:
                 Case 14
                     ' A missing or invalid value for 14 or 15 ends with False, while a null 16 or
                     ' 17 is only skipped.
-                    If IsDBNull(rsRetHeader.Fields("pfrValor").Value) Then Exit Function
-                    If Not IsDate(rsRetHeader.Fields("pfrValor").Value) Then Exit Function
+                    If IsDBNull(rsRetHeader.Fields("pfrValor").Value) Then GoTo FimProc
+                    If Not IsDate(rsRetHeader.Fields("pfrValor").Value) Then GoTo FimProc
                     dDataParam = CDate(rsRetHeader.Fields("pfrValor").Value)
                     ' A contract starting after the parameter date ends the check with False. One
                     ' starting on that day or earlier passes. For example, a start one day later
                     ' gives a DateDiff of 1 and fails.
-                    If DateDiff("d", dDataParam, rsPesEmp.Fields("pfuDtInicioContrato").Value) > 0 Then Exit Function
+                    If DateDiff("d", dDataParam, rsPesEmp.Fields("pfuDtInicioContrato").Value) > 0 Then GoTo FimProc
                     iValidaRegra1 = True
 
                     'Regra 2 ponto inicial para preenchimento do tipo de retorno
                 Case 15
-                    If IsDBNull(rsRetHeader.Fields("pfrValor").Value) Then Exit Function
-                    If Not IsNumeric(rsRetHeader.Fields("pfrValor").Value) Then Exit Function
+                    If IsDBNull(rsRetHeader.Fields("pfrValor").Value) Then GoTo FimProc
+                    If Not IsNumeric(rsRetHeader.Fields("pfrValor").Value) Then GoTo FimProc
                     If rsRetHeader.Fields("pfrValor").Value <> 1 And _
-                     rsRetHeader.Fields("pfrValor").Value <> 2 Then Exit Function
+                     rsRetHeader.Fields("pfrValor").Value <> 2 Then GoTo FimProc
 
                     pTpRetornoFer = rsRetHeader.Fields("pfrValor").Value
                     iValidaRegra2 = True
@@ -309,12 +309,12 @@ TrataErro:
             If Not IsDBNull(rsTemp.Fields("tppESTpRegimeTrab").Value) Then
                 ' Only regime type 1 goes on. A missing person type, a null regime or any other
                 ' value returns False without reading the calendars.
-                If rsTemp.Fields("tppESTpRegimeTrab").Value <> 1 Then Exit Function
+                If rsTemp.Fields("tppESTpRegimeTrab").Value <> 1 Then GoTo FimProc
             Else
-                Exit Function
+                GoTo FimProc
             End If
         Else
-            Exit Function
+            GoTo FimProc
         End If
 
         'Verifica o calendario da Filial, no caso não inclui feriado
@@ -326,13 +326,16 @@ TrataErro:
         ' accepts types 1 and 2.
         sSQL = sSQL & " AND (TipoOcorrencia = 2)"
 
+        rsTemp.Close()
+        rsTemp = Nothing
+
         iGoResume = 1
 
         rsTemp = HSIS.BDConexao.Execute(sSQL)
 
         If Not rsTemp.EOF Then
             CR_f77VerifDiaNaoTrab = True
-            Exit Function
+            GoTo FimProc
         End If
 VerificaHorario:
         ' Reset here so that any error from this point on is logged and returns False instead of
@@ -349,6 +352,8 @@ VerificaHorario:
         sSQL = sSQL & " AND HC.Dia = " & CR77Lib.oLib.CR_FormatData(CStr(pData), CR77LibLogin.HSIS.BDClasse)
         sSQL = sSQL & " AND (HC.TipoOcorrencia=1 OR HC.TipoOcorrencia=2)"
 
+        If Not rsTemp Is Nothing Then rsTemp.Close()
+        rsTemp = Nothing
         rsTemp = HSIS.BDConexao.Execute(sSQL)
 
         If Not rsTemp.EOF Then
