@@ -221,6 +221,7 @@ Erro:
                 vSQL = "SELECT bcoCodBancoAgencia FROM BANCO_AGENCIA WHERE bcoCodBanco = '" & Replace(vBanco, "'", "''") & "'"
                 vSQL = vSQL & " ORDER BY bcoCodBancoAgencia "
 
+                If Not rs Is Nothing Then rs.Close()
                 rs = HSIS.BDConexao.Execute(vSQL)
 
                 i = 0
@@ -237,6 +238,7 @@ Erro:
                     vSQL = "SELECT masEdicaoFormat, masEdicaoMask FROM MASCARA_EDICAO "
                     vSQL = vSQL & " WHERE masNroCampo=" & pNMasc
                     vSQL = vSQL & " AND masCampoDesemp ='" & Replace(Trim(rs.Fields("bcoCodBancoAgencia").Value), "'", "''") & "'"
+                    If Not rsBco Is Nothing Then rsBco.Close()
                     rsBco = HSIS.BDConexao.Execute(vSQL)
 
                     If Not rsBco.EOF Then
@@ -310,6 +312,7 @@ Erro:
             vSQL = "SELECT masEdicaoFormat, masEdicaoMask FROM MASCARA_EDICAO "
             vSQL = vSQL & " WHERE masNroCampo=" & pNMasc
             vSQL = vSQL & " AND masCampoDesemp ='" & Replace(Trim(rs.Fields("bcoCodBancoAgencia").Value), "'", "''") & "'"
+            If Not rsBco Is Nothing Then rsBco.Close()
             rsBco = HSIS.BDConexao.Execute(vSQL)
 
             If Not rsBco.EOF Then
@@ -641,7 +644,7 @@ Erro:
         vSQL = vSQL & " AND lmoCodLotacao = '" & Replace(pCodLot, "'", "''") & "'"
         vSQL = vSQL & " AND lmoCodMaoObra = '" & Replace(pCodMDO, "'", "''") & "'"
 
-        vSQL = vSQL & " AND lmoCodTime = cadCodDetAssunto"
+        vSQL = vSQL & " AND lmoCodMaoObra = cadCodDetAssunto"
         rs = HSIS.BDConexao.Execute(vSQL)
 
         ' True only when this exact company, department and workforce code combination has a row.
