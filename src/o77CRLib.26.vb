@@ -743,6 +743,8 @@ GetPresencaCipa_Err:
         strSql += " SELECT craTextoAta "
         strSql += " FROM SAU_CIPA_REUNIAO_ORD_ATA, SAU_CIPA_REUNIAO_ORD "
         strSql += " WHERE craDataReuniao = croDataReuniao "
+        strSql += " AND craCodEmpresa = croCodEmpresa "
+        strSql += " AND craCodCIPA = croCodCipa "
         strSql = strSql & " AND croDataReuniaoEfetiva = " & CR77Lib.oLib.CR_FormatData(pDataReu, mvarTipoBanco)
         strSql = strSql & " AND craCodEmpresa = '" & Replace(pCodEmp, "'", "''") & "' "
         strSql = strSql & " AND craCodCIPA = '" & Replace(pCodCipa, "'", "''") & "' "
