@@ -48,6 +48,9 @@ L1:
             CR_fGetCpfMedico = mAdor.Fields("smdCPFNumeroDigito").Value
         End If
 Trata_Erro:
+        If Not mAdor Is Nothing Then
+            mAdor.Close()
+        End If
         mAdor = Nothing
         Exit Function
 L1:
@@ -69,6 +72,9 @@ L1:
             CR_fGetNisMedico = mAdor.Fields("smdNIS").Value
         End If
 Trata_Erro:
+        If Not mAdor Is Nothing Then
+            mAdor.Close()
+        End If
         mAdor = Nothing
         Exit Function
 L1:
