@@ -96,6 +96,8 @@ trata_erro:
 		' CONTROLE_GLOBAL is read without an EOF check. With no row, the field access raises and
 		' the function returns -1 through trata_erro.
 		Sql = "SELECT * FROM CONTROLE_GLOBAL"
+		rs.Close()
+		rs = Nothing
 		rs = CR77LibLogin.HSIS.BDConexao.Execute(Sql)
 		iCodControle = rs.Fields("ctlUltColab").Value + 1
 		rs.Close()
@@ -170,6 +172,8 @@ trata_erro:
 			GoTo Saida
 		End If
 		
+		rs.Close()
+		rs = Nothing
 		Sql = "SELECT Max(matriculaESocial) as M "
 		Sql = Sql & " FROM ESO_REG_PRELIMINAR"
 		Sql = Sql & " WHERE CodEmpresa = '" & Replace(pCodEmpresa, "'", "''") & "'"
@@ -250,12 +254,12 @@ trata_erro:
 				' Rows come in ascending Dia order, and each row matching the current candidate
 				' pushes it one day on. The first gap ends the walk. For example, pData 10/03 with
 				' rows 10/03, 11/03 and 13/03 gives ix = 2 and returns 12/03. A second row for the
-				' same day also ends the walk, because pData has already moved past it.
+				' same day is skipped, because pData has already moved past it.
 				While Not rsHoras.EOF
 					If VBLibrary.VB6VariantMethods.DateDiff6("d", rsHoras.Fields("Dia").Value, CDate(pData), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) = 0 Then
 						ix = ix + 1
 						pData = CStr(VBLibrary.VB6VariantMethods.DateAdd6("d", 1, CDate(pData)))
-					Else 
+					ElseIf VBLibrary.VB6VariantMethods.DateDiff6("d", rsHoras.Fields("Dia").Value, CDate(pData), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) < 0 Then
 						Exit While
 					End If
 					rsHoras.MoveNext()
