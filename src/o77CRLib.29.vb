@@ -663,6 +663,9 @@ L1:
                 CR_fGetTipoContrESocial = rs.Fields("cadCodTipoContrESocial").Value
             End If
         End If
+        If Not rs Is Nothing Then
+            rs.Close()
+        End If
         rs = Nothing
     End Function
 
