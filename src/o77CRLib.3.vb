@@ -172,9 +172,9 @@ CR_f76GetCodSindicatoCategProf_ERR:
 		msfMaxVersao = ""
 		msfVersaoAux = ""
 		msfDataGer = ""
+		Dim rsLib As ADODB.Recordset = Nothing
 		
 		Try
-			Dim rsLib As ADODB.Recordset = Nothing
 			Dim nPos As Short
 			Dim nVersao As Short
 			Dim nMaxVersao As Short
@@ -224,6 +224,8 @@ CR_f76GetCodSindicatoCategProf_ERR:
 			msfVersao = ""
 		Finally
 			CR_f76GetDBVersao = msfVersao
+			If Not rsLib Is Nothing Then rsLib.Close()
+			rsLib = Nothing
 		End Try
 	End Function
 	
@@ -300,6 +302,8 @@ ExecConsulta:
 			msfParam = msfParam & " WHERE cmpTabNome = '" & Replace(pTabela, "'", "''") & "' "
 			msfParam = msfParam & " AND UPPER(cmpNome) =  '" & Replace(pCodCampo, "'", "''") & "'"
 			nPrimTentat = True
+			rsLib.Close()
+			rsLib = Nothing
 			GoTo ExecConsulta
 		End If
 		
