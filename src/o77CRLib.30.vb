@@ -99,7 +99,7 @@ Partial Friend Class o77CRLib
         BDConsulta = CR77LibLogin.HSIS.BDConexao.Execute(sBuffer)
         If Not BDConsulta.EOF Then
             If IsDBNull(BDConsulta.Fields("cadTipoSalHmlg").value) Then
-                CR_fGetTipoSalHmlg = 0
+                CR_fGetTipoSalHmlg = ""
             Else
                 CR_fGetTipoSalHmlg = BDConsulta.Fields("cadTipoSalHmlg").value
             End If
