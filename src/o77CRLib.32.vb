@@ -63,7 +63,7 @@ Partial Friend Class o77CRLib
                 DataAquis = CStr(VB.Day(pDataI)) & "/" & Format6(VB.Month(DataInicio), "0#", 0, 0) & "/" & CStr(VB.Year(DataInicio))
                 DataAquis = CDate(DataAquis).ToString("dd/MM/yyyy")
             Else
-                DataAquis = CStr(VB.Day(pDataI)) & "/" & Format6(VB.Month(DateAdd("m", -1, DataInicio)), "0#", 0, 0) & "/" & CStr(VB.Year(DateAdd("m", -1, DataInicio)))
+                DataAquis = DateAdd("m", DateDiff("m", pDataI, DataInicio) - 1, pDataI)
                 DataAquis = CDate(DataAquis).ToString("dd/MM/yyyy")
             End If
 
@@ -71,7 +71,7 @@ Partial Friend Class o77CRLib
             Do While DateDiff("d", DtFim, DataFimAfast) >= 0
                 DifDiasAfast = DifDiasAfast + 1
                 'determina data limite do CONAJUR
-                DataLimiteConajur = DateAdd("d", -1, DateAdd("m", 1, DataAquis))
+                DataLimiteConajur = DateAdd("d", -1, DateAdd("m", DateDiff("m", pDataI, DataAquis) + 1, pDataI))
                 If DateDiff("d", DataLimiteConajur, DataFimAfast) < 0 Then
                     DataLimiteConajur = DataFimAfast
                 End If
@@ -95,8 +95,8 @@ Partial Friend Class o77CRLib
                 End If
                 ' Moves to the next share. Its first day is rebuilt from the day of pDataI, so
                 ' short months do not shift the anchor.
-                DataAquis = DateAdd("m", 1, DataAquis)
-                DtFim = CStr(VB.Day(pDataI)) & "/" & Format6(VB.Month(DataAquis), "0#", 0, 0) & "/" & CStr(VB.Year(DataAquis))
+                DataAquis = DateAdd("m", DateDiff("m", pDataI, DataAquis) + 1, pDataI)
+                DtFim = DataAquis
                 DtFim = CDate(DtFim).ToString("dd/MM/yyyy")
             Loop
 
@@ -314,6 +314,7 @@ ERRO_CR_f77NroAvosPerdSuspContr:
                 DataAqs = vAjust(i).Data
             Else
                 DataAqs = vAjust(i - 1).Data
+                If vAjust(i).NrGeral <> 0 Then DataAqs = vAjust(i).Data
                 DataAqs = DateAdd6("d", 1, DataAqs)
             End If
 
