@@ -11,10 +11,12 @@ Partial Friend Class o77CRLib
         vSQL = "UPDATE PESSOA_FUNC"
         vSQL = vSQL & " SET "
         vSQL = vSQL & " pfuCodSecretaria1 = 0"
-        vSQL = vSQL & ",pfuCodSecretaria2 = 0"
-        ' Both secretary columns are zeroed on every matching row. A row where this person is
-        ' secretary 1 also loses whatever is in secretary 2, and the other way round.
-        vSQL = vSQL & " WHERE (pfuCodSecretaria1 = " & pCodPessoa & " Or pfuCodSecretaria2 = " & pCodPessoa & ")"
+        vSQL = vSQL & " WHERE pfuCodSecretaria1 = " & pCodPessoa
+        CR77LibLogin.HSIS.BDConexao.Execute(vSQL)
+        ' Each secretary column is zeroed only on rows where it holds this person; the other
+        ' column on the same row keeps its value.
+        vSQL = "UPDATE PESSOA_FUNC SET pfuCodSecretaria2 = 0"
+        vSQL = vSQL & " WHERE pfuCodSecretaria2 = " & pCodPessoa
 
         CR77LibLogin.HSIS.BDConexao.Execute(vSQL)
         ' True once the UPDATE runs, even when no row matched, because the affected row count is
@@ -665,6 +667,8 @@ CR_fVerifSolicitacaoDepend_Err:
 
         ' Solicitação de Alterações Salariais Pendente
         '---------------------------------------------
+        If Not oRs Is Nothing Then oRs.Close()
+        oRs = Nothing
         vSQL = "SELECT * FROM SOLIC_ALTERACAO_SALARIO "
         vSQL = vSQL & " WHERE sasSituacao = 0"
         oRs = CR77LibLogin.HSIS.BDConexao.Execute(vSQL, , 0)
