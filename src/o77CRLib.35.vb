@@ -373,6 +373,8 @@ TrataErro:
         MeuSQL = MeuSQL & " WHERE ttpCodEmpresa='" & Replace(pEmpTpFolha, "'", "''") & "'"
         MeuSQL = MeuSQL & " AND ttpTipoFolha='" & Replace(pTpFolha, "'", "''") & "'"
         MeuSQL = MeuSQL & " AND ttpTipoPessoa='" & Replace(vTpPessoa, "'", "''") & "'"
+        rs.Close()
+        rs = Nothing
         rs = HSIS.BDConexao.Execute(MeuSQL)
 
         If Not rs.EOF Then
@@ -506,6 +508,8 @@ TrataErro:
                     vRetorno = 1
                 End If
 
+                rs.Close()
+                rs = Nothing
                 rs = HSIS.BDConexao.Execute(MeuSQL)
 
                 If rs.EOF Then
