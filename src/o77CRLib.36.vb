@@ -100,7 +100,7 @@ Partial Friend Class o77CRLib
                     If Trim(Mid(pTpPessMens, lPosicao, 1)) = "," Then
                         If lPosicao < VB6Methods.Len6(pTpPessMens) Then sTpPess = sTpPess & "','"
                     Else
-                        sTpPess = sTpPess & Mid(pTpPessMens, lPosicao, 1)
+                        sTpPess = sTpPess & Replace(Mid(pTpPessMens, lPosicao, 1), "'", "''")
                     End If
                 End If
                 lPosicao = lPosicao + 1
@@ -129,7 +129,7 @@ Partial Friend Class o77CRLib
                         ' Every "0" character is skipped, not only a whole code, so a code of 0
                         ' leaves an empty entry: "0,1" becomes "'','1'".
                         If (Mid(pTpSitMens, lPosicao, 1)) <> "0" Then
-                            sTpSit = sTpSit & Mid(pTpSitMens, lPosicao, 1)
+                            sTpSit = sTpSit & Replace(Mid(pTpSitMens, lPosicao, 1), "'", "''")
                         End If
                     End If
                 End If
@@ -589,6 +589,7 @@ Erro_CR_fVerifVctoPrazos:
             'Usar o array de modulos se for supervisor
             For nContador = 1 To 32
                 pCbMod.AddItem(CR77Lib.CR_vModulo(nContador).Nome, -1)
+                pCbMod.ItemData(pCbMod.NewIndex) = nContador
                 ' DoEvents lets the form process messages while the list fills.
                 Call VB6Methods.DoEvents6()
             Next nContador
