@@ -419,7 +419,7 @@ Erro_CarregaTpAltSal:
 		rs_Renamed = CR77LibLogin.HSIS.BDConexao.Execute(sSQL_Renamed)
 		
 		' There is no EOF guard before the loop. An empty result simply adds nothing.
-		Do While Not rs_Renamed.EOF
+		Do While Not rs_Renamed Is Nothing AndAlso Not rs_Renamed.EOF
 			
 			' The separator is "-" with no spaces, unlike the branch and phase lists.
 			pCbBenef.AddItem(rs_Renamed.Fields("cadCodDetAssunto").Value & "-" & rs_Renamed.Fields("cadDenominacao").Value)
@@ -618,7 +618,7 @@ Erro_CarregaTradFol:
 		rs_Renamed = CR77LibLogin.HSIS.BDConexao.Execute(sSQL_Renamed)
 		
 		n = 0
-		If Not rs_Renamed.EOF Then
+		If Not rs_Renamed Is Nothing AndAlso Not rs_Renamed.EOF Then
 			'
 			If (pModo = 1) Or (pModo = 3) Or (pModo = 5) Then
 				pCbTpPess.AddItem("TODOS")
