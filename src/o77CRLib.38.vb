@@ -71,7 +71,7 @@ Partial Friend Class o77CRLib
 
         rs = HSIS.BDConexao.Execute(mSQL, , 0)
 
-        If rs.EOF = False Then
+        If Not rs Is Nothing AndAlso rs.EOF = False Then
             Do While rs.EOF = False
                 If Trim(mGEF) = "CST0007" Then
                     ' InStr is a substring test, so a person type is kept whenever its code text
@@ -153,7 +153,7 @@ PROXIMODETPP:
 
         rs = HSIS.BDConexao.Execute(mSQL, , 0)
 
-        If rs.EOF = False Then
+        If Not rs Is Nothing AndAlso rs.EOF = False Then
             Do While rs.EOF = False
                 If Trim(mGEF) = "CST0007" Then
                     mTestaDesm = InStr(mDesmembraGEF, rs.Fields("tppCodTipoPessoa").Value)
@@ -301,6 +301,8 @@ L_f77SequenciaGenerica_Erro:
         Else
             CR_fBuscaLotPonto = ""
         End If
+        rs.Close()
+        rs = Nothing
 
     End Function
 
@@ -319,14 +321,19 @@ L_f77SequenciaGenerica_Erro:
 
         If Trim(pHora) = "" Then Exit Function
 
-        ' One digit is whole hours ("7" gives 420). Two to four characters without a colon in the
-        ' third position are split into the first two and last two characters ("0830" gives 510).
+        ' One or two digits are whole hours ("7" gives 420, "12" gives 720). Three or four characters
+        ' without a colon in the third position are split into the first two and last two characters
+        ' ("0830" gives 510); a colon in the second position is read as h:mm ("9:30" gives 570).
         ' Five characters are read as hh:mm ("13:45" gives 825), and longer text keeps only the
         ' first five, dropping seconds.
         If VBLibrary.VB6Methods.Len6(pHora) = 1 Then
             mHora = "0" & pHora & ":00"
+        ElseIf VBLibrary.VB6Methods.Len6(pHora) = 2 Then
+            mHora = pHora & ":00"
         ElseIf VBLibrary.VB6Methods.Len6(pHora) < 5 Then
-            If Mid(pHora, 3, 1) <> ":" Then
+            If Mid(pHora, 2, 1) = ":" Then
+                mHora = "0" & pHora
+            ElseIf Mid(pHora, 3, 1) <> ":" Then
                 mHora = Left(pHora, 2) & ":" & Right(pHora, 2)
             Else
                 Exit Function
@@ -477,8 +484,10 @@ TrataErro:
             ' Concatenating with "" turns a null union code into an empty string. The other fields
             ' are assigned as read.
             CodSind = "" & rs.Fields("pffCodSindicato").Value
+            rs.Close()
             Return (0)
         Else
+            rs.Close()
             Return (-1)
         End If
 
@@ -579,6 +588,8 @@ TrataErro:
             If rs.EOF Then
                 GoTo LeaveFunction
             End If
+
+            CR_fVerifVctoContrato = 1
 
             Do While rs.EOF = False
 
