@@ -428,6 +428,7 @@ TrataErro:
         ' the text values.
         SQL = SQL & " AND T.DataVigencia=" & CR77Lib.oLib.CR_fFormatData(sDtVigencia, mvarTipoBanco)
         SQL = SQL & " AND T.CodClasse='" & Replace(PCodClasse, "'", "''") & "'"
+        SQL = SQL & " ORDER BY T.NroNivel ASC"
 
         rs = CR77LibLogin.HSIS.BDConexao.Execute(SQL)
 
@@ -678,6 +679,8 @@ TrataErro:
         SQL = SQL & " AND T.CodClasse='" & Replace(PCodClasse, "'", "''") & "'"
         SQL = SQL & " AND T.NroNivel=" & pNroNivelMedio
 
+        rs.Close()
+        rs = Nothing
         rs = CR77LibLogin.HSIS.BDConexao.Execute(SQL)
 
         If rs.EOF Then
