@@ -58,7 +58,7 @@ Erro_GetInfGrupoHorario:
 
         Call CR77Lib.oErr.CR_ExibeErros(Err.Number, Err.Description, 16, "Busca Informações Grupo Horário", 0)
 
-        CR_f76GetInfGrupoHorario = ""
+        CR_f76GetInfGrupoHorario = 0#
         Resume Fim
 
     End Function
@@ -669,6 +669,8 @@ Erro_BCO_GetNroBancoAtivo:
             SQL = SQL & " AND DataAlteracao < " & CR77Lib.oLib.CR_FormatData(pDataProxDissidio, mvarTipoBanco)
             SQL = SQL & " AND CodMotivo = '" & CR_fSqlTexto(pCodHistAdmissao) & "'"
             SQL = SQL & " ORDER BY DataAlteracao ASC"
+            rs.Close()
+            rs = Nothing
 
             rs = CR77LibLogin.HSIS.BDConexao.Execute(SQL, , 0)
             If Not rs.EOF Then
