@@ -528,6 +528,8 @@ L_ERRO:
 
             vSql = "SELECT ChaveAcesso FROM SIS_MODULO_LIBERADO "
             vSql = vSql & " WHERE NroModulo = " & mvarNroModulo
+            rRes.Close()
+            rRes = Nothing
             rRes = HSIS.BDConexao.Execute(vSql, , 0)
 
             If Not rRes.EOF Then
