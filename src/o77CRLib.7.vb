@@ -13,7 +13,7 @@ Partial Friend Class o77CRLib
         Dim mvarErro As Short
         Dim rs As ADODB.Recordset
 
-        On Error Resume Next
+        On Error GoTo Trata_Erro
 
         pValorRet = 0
 
@@ -97,6 +97,8 @@ Trata_Erro:
         ' The user code is upper-cased before the lookup. If the user is not found, the stored
         ' code and password stay empty for the comparison below.
         If Not rs.EOF Then mvarSenhaUsuario = rs.Fields("Senha").Value : mvarCodUsuario = rs.Fields("Codigo").Value
+        rs.Close()
+        rs = Nothing
 
         mvarSQL = "SELECT smdCodigoUsr, smdSenhaUsr FROM SAU_MEDICO WHERE smdCodEmpresa = $[" & pEmpExMed & "]"
         With CR77Lib.oSQL
@@ -249,6 +251,8 @@ Trata_Fim:
         Else
             mvarDiaDif = 0
             mvarDiaRef = mvarNovoVecto
+            rs.Close()
+            rs = Nothing
 
             'Busca Dia Útil
             mvarSQL = "SELECT * FROM FIN_CALEND_DETALHE "
@@ -417,6 +421,8 @@ Trata_Erro:
         mvarSQLWhere = "SELECT COUNT(1) AS TotReg" & mvarSQLJoins
         rs = CR77LibLogin.HSIS.BDConexao.Execute(mvarSQLWhere)
         mvarQtdPessoa = Val(0 & rs.Fields("TotReg").Value)
+        rs.Close()
+        rs = Nothing
 
         ' 0 means not found or error, -1 means more than one match, and any other value is the
         ' single person code.
@@ -468,6 +474,8 @@ Trata_Erro:
         mvarSQLWhere = "SELECT COUNT(1) AS TotReg" & mvarSQLJoins
         rs = CR77LibLogin.HSIS.BDConexao.Execute(mvarSQLWhere)
         mvarQtdPessoa = Val(0 & rs.Fields("TotReg").Value)
+        rs.Close()
+        rs = Nothing
 
         If mvarQtdPessoa = 0 Then
             mvarSQLJoins = Replace(mvarSQLJoins, " AND mteUltSituacao <> '3'", " AND mteUltSituacao = '3'")
@@ -525,6 +533,8 @@ Trata_Erro:
         mvarSQLWhere = "SELECT COUNT(1) AS TotReg" & mvarSQLJoins
         rs = CR77LibLogin.HSIS.BDConexao.Execute(mvarSQLWhere)
         mvarQtdPessoa = Val(0 & rs.Fields("TotReg").Value)
+        rs.Close()
+        rs = Nothing
 
         ' Returns 0 for none or error, 1 for a single match, and 2 for several. With several,
         ' pCodPessoa is the lowest code and pListaCodPessoa lists all codes ascending, comma
