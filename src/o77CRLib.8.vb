@@ -68,6 +68,7 @@ Partial Friend Class o77CRLib
             ' The order does not affect the result, since each row only sets flags.
             tSql = tSql & " ORDER BY hciCodConv ASC"
 
+            If Not tRs Is Nothing Then tRs.Close() : tRs = Nothing
             tRs = CR77LibLogin.HSIS.BDConexao.Execute(tSql)
 
             If Not tRs.EOF Then
@@ -182,6 +183,7 @@ L1:
 
             tSql = tSql & " ORDER BY hciCodConv ASC"
 
+            If Not tRs Is Nothing Then tRs.Close() : tRs = Nothing
             tRs = CR77LibLogin.HSIS.BDConexao.Execute(tSql)
 
             If Not tRs.EOF Then
@@ -280,6 +282,8 @@ L1:
                 ' Codes are sorted in descending order, so pCodPessoa gets the highest code and
                 ' pListaCodPessoa lists them all, e.g. "120,87,15".
                 tSql1 = tSql1 & " ORDER BY pfiCodPessoa DESC"
+                tRs.Close()
+                tRs = Nothing
                 tRs = CR77LibLogin.HSIS.BDConexao.Execute(tSql1)
                 If Not tRs.EOF Then
                     pCodPessoa = CInt(tRs.Fields("pfiCodPessoa").Value)
@@ -297,6 +301,8 @@ L1:
             ' Only a count of exactly 1 reaches here.
             Case Else
                 tSql1 = "SELECT pfiCodPessoa" & tSql
+                tRs.Close()
+                tRs = Nothing
                 tRs = CR77LibLogin.HSIS.BDConexao.Execute(tSql1)
                 If Not tRs.EOF Then
                     CR_f77BuscaCodPessoaAtivaFFPeloCPF = 1
@@ -358,6 +364,8 @@ L1:
             tSQL = tSQL & " AND HistDtInicio <= " & CR77Lib.oLib.CR_FormatData(pDataInicial, CR77LibLogin.HSIS.BDClasse)
             tSQL = tSQL & " AND (HistDtFim >= " & CR77Lib.oLib.CR_FormatData(pDataFinal, CR77LibLogin.HSIS.BDClasse)
             tSQL = tSQL & " OR HistDtFim is Null)"
+            tRs.Close()
+            tRs = Nothing
             tRs = CR77LibLogin.HSIS.BDConexao.Execute(tSQL)
             If Not tRs.EOF Then
                 CR_f77SeExisteColabEmpFilLotCargo = 1
@@ -404,12 +412,16 @@ L1:
                 ' With several rows, pCodPessoa is the person with the latest contract start, and
                 ' ties go to the highest code.
                 tSql1 = tSql1 & " ORDER BY pfuDtInicioContrato DESC, pfiCodPessoa DESC"
+                tRs.Close()
+                tRs = Nothing
                 tRs = CR77LibLogin.HSIS.BDConexao.Execute(tSql1)
                 If Not tRs.EOF Then
                     pCodPessoa = CInt(tRs.Fields("pfiCodPessoa").Value)
                 End If
             Case Else
                 tSql1 = "SELECT pfiCodPessoa" & tSql
+                tRs.Close()
+                tRs = Nothing
                 tRs = CR77LibLogin.HSIS.BDConexao.Execute(tSql1)
                 If Not tRs.EOF Then
                     CR_f77BuscaCodPessoaAtivaPeloCPFAdmissao = 1
