@@ -438,6 +438,7 @@ Trata_Erro:
         Else
             pCodMedico = 0 & RS.Fields("scrCodMedico").Value
             pCodNIS = "" & RS.Fields("scrNIT").Value
+            CR_f77BuscaMedicoRespMonitBio = True
         End If
 
 Trata_Fim:
@@ -554,6 +555,9 @@ Trata_Erro:
         End If
 
 Trata_Fim:
+        If Not rst Is Nothing Then
+            rst.Close()
+        End If
         rst = Nothing
         Exit Function
 Trata_Erro:
@@ -579,6 +583,7 @@ Trata_Erro:
         If Not RS.EOF Then
             pNomeUsr = "" & RS.Fields("Nome").Value
             pEmailUsr = "" & RS.Fields("Email").Value
+            CR_f77BuscaNomeUsr = (Err.Number = 0)
         End If
 
         If Not RS Is Nothing Then
