@@ -63,6 +63,9 @@ Partial Friend Class o77CRLib
         mRet = True
 
 CR_f77GetVlrRubFF_Fim:
+        If Not rst Is Nothing Then
+            rst.Close()
+        End If
         rst = Nothing
         CR_f77GetVlrRubFF = mRet
         Exit Function
@@ -391,6 +394,8 @@ CR_f760047_Error:
                 GoTo CR_f76AtualizaValoresGPS_Fim
             End If
         End If
+        rst.Close()
+        rst = Nothing
 
         ' Zeroing every row first means GPRS rows with no GPS_VALORES in the range end at zero
         ' instead of keeping old totals. This step also clears grpCompetRet.
@@ -435,10 +440,10 @@ CR_f760047_Error:
                 mSQL = mSQL & " AND gpsCompet <= " & pCompetFim & ")"
             End If
         End If
-        ' If all three competences are 0, no WHERE has been written. In that case this AND needs a
-        ' WHERE before it, so a company filter needs at least one non-zero competence.
+        ' If all three competences are 0, no WHERE has been written. In that case the company
+        ' filter starts the WHERE itself instead of adding an AND.
         If Trim(pCodEmpresa) <> "" Then
-            mSQL = mSQL & " AND gpsCodEmpresa = '" & Replace(pCodEmpresa, "'", "''") & "'"
+            mSQL = mSQL & If(InStr(mSQL, " WHERE ") > 0, " AND", " WHERE") & " gpsCodEmpresa = '" & Replace(pCodEmpresa, "'", "''") & "'"
         End If
         mSQL = mSQL & " GROUP BY gpsCodEmpresa, gpsCodGPS"
         mSQL = mSQL & " ORDER BY gpsCodEmpresa, gpsCodGPS"
@@ -637,6 +642,9 @@ CR_f77BuscaHistSalarialDocumentos_Error:
         CR_f77HistSalBuscaDataAltOriginal = 0
 
 CR_f77HistSalBuscaDataAltOriginal_Fim:
+        If Not rst Is Nothing Then
+            rst.Close()
+        End If
         rst = Nothing
         Exit Function
 
