@@ -56,6 +56,8 @@ Partial Friend Class o77CRLib
         ' when older rows have dates.
         Sql = Sql & " FROM SAU_CIPA_MEMBRO WHERE cipCodPessoa = " & pCodPessoa
         Sql = Sql & " ORDER BY cipDataFimEstabilidade DESC "
+        If Not RsDir Is Nothing Then RsDir.Close()
+        RsDir = Nothing
         RsDir = CR77LibLogin.HSIS.BDConexao.Execute(Sql)
 
         If RsDir.EOF = False Then
@@ -73,6 +75,8 @@ Partial Friend Class o77CRLib
         ' Leaves are scanned newest start first, and the loop stops at the first one that
         ' protects.
         Sql = Sql & " ORDER BY hafDataInicioAfast DESC "
+        If Not RsDir Is Nothing Then RsDir.Close()
+        RsDir = Nothing
         RsDir = CR77LibLogin.HSIS.BDConexao.Execute(Sql)
 
         If RsDir.EOF = False Then
@@ -120,7 +124,7 @@ Partial Friend Class o77CRLib
                 ' Global parameters 55 and 56 hold user-field numbers: one field holds a date and
                 ' the other a yes/no flag.
                 iRet = CR77Lib.oFAD.CR_fGetParamGEF(0, "", 0, 55, valorString)
-                If Len6(Trim(valorString)) = 0 And Not IsNumeric6(Trim(valorString)) Then
+                If Len6(Trim(valorString)) = 0 Or Not IsNumeric6(Trim(valorString)) Then
                     ' A parameter error only skips this block. Later blocks still run and the
                     ' function does not return -1.
                     iRet = CR77Lib.oErr.CR_ExibeErros(24, "", 64, "Comando: EstAposentadoria (Falta Parâmetro Global 55 ou Inválido)", 1)
@@ -129,7 +133,7 @@ Partial Friend Class o77CRLib
                 IntCampoData = CShort(Val(Trim(valorString)))
                 valorString = ""
                 iRet = CR77Lib.oFAD.CR_fGetParamGEF(0, "", 0, 56, valorString)
-                If Len6(Trim(valorString)) = 0 And Not IsNumeric6(Trim(valorString)) Then
+                If Len6(Trim(valorString)) = 0 Or Not IsNumeric6(Trim(valorString)) Then
                     iRet = CR77Lib.oErr.CR_ExibeErros(24, "", 64, "Comando: EstAposentadoria (Falta Parâmetro Global 56 ou Inválido)", 1)
                     GoTo FimEstAposentadoria
                 End If
@@ -333,7 +337,7 @@ FimEstRetornoFerias:
                 iRet = CR77Lib.oFAD.CR_fGetParamGEF(0, "", 0, 57, valorString)
                 ' In this block a missing parameter does not jump. It falls through the Else chain
                 ' with bEstabil still 0, so code 10 is not set.
-                If Len6(Trim(valorString)) = 0 And Not IsNumeric6(Trim(valorString)) Then
+                If Len6(Trim(valorString)) = 0 Or Not IsNumeric6(Trim(valorString)) Then
                     iRet = CR77Lib.oErr.CR_ExibeErros(24, "", 64, "Comando: EstLicCasamentoa (Falta Parâmetro Global 57 ou Inválido)", 1)
                 Else
                     IntCampoCasamento = CShort(Val(Trim(valorString)))
@@ -377,6 +381,8 @@ FimEstLicCasamento:
                 If Sair = 0 Then
                     ' Runs only when no earlier rule matched, so PCD never replaces codes 1 to 3.
                     Sql = "SELECT pfiEstabilidadePCD FROM PESSOA_FISICA WHERE pfiCodPessoa = " & pCodPessoa
+                    If Not RsDir Is Nothing Then RsDir.Close()
+                    RsDir = Nothing
                     RsDir = CR77LibLogin.HSIS.BDConexao.Execute(Sql)
                     If RsDir.EOF = False Then
                         ' Eight-digit year-month-day strings sort the same way as the dates they
