@@ -37,6 +37,7 @@ Partial Friend Class o77CRLib
         End If
 
 Exit_Renamed:
+        If Not rs Is Nothing Then rs.Close()
         rs = Nothing
         Exit Function
 Erro_Renamed:
@@ -230,6 +231,8 @@ Trata_Erro:
             Sql = Sql & " AND TipoControle = " & pTipoCtrl
             Sql = Sql & " AND DataPrevista < " & oLib.CR_FormatData(wDataPrev, mvarTipoBanco)
             Sql = Sql & " AND AtivRealizada = 0"
+            rs.Close()
+            rs = Nothing
             rs = CR77LibLogin.HSIS.BDConexao.Execute(Sql, , 0)
             'Analisa se houve retorno do Select
             If Not rs.EOF Then
