@@ -246,6 +246,7 @@ Friend Class o77CadAFD
             BuscaChave = True
         End If
         '
+        mDset.Close()
         mDset = Nothing
     End Function
     '
@@ -311,6 +312,7 @@ Friend Class o77CadAFD
             End If
         End If
         '
+        mDset.Close()
         mDset = Nothing
     End Function
     '
