@@ -113,9 +113,9 @@ Friend Class o77CadAFD003
         ' Lets the form repaint while a long result set is read.
         VBLibrary.VB6Methods.DoEvents6()
       Loop
-      mDset.Close()
-      mDset = Nothing
     End If
+    mDset.Close()
+    mDset = Nothing
   End Sub
 
   ''' <summary>
