@@ -50,7 +50,11 @@ Friend Class o77CadCP_BN
 
   Public ReadOnly Property Contador() As Short
     Get
-      Contador = mCP_BNs.Count
+      If mCP_BNs Is Nothing Then
+        Contador = 0
+      Else
+        Contador = mCP_BNs.Count
+      End If
     End Get
   End Property
 
@@ -127,9 +131,9 @@ Friend Class o77CadCP_BN
       Err.Raise(1020, ctObj & "Inclui", , ctErr)
     End If
 
-    ' BuscaChave tests the whole table, not the key of pObjeto. The insert therefore runs only
-    ' when CP_BN has no rows at all.
-    If Me.BuscaChave() Then
+    ' BuscaChave tests the whole table and ExisteChave tests the key of pObjeto, so the insert
+    ' runs when no row holds that address and notice.
+    If Me.BuscaChave() AndAlso ExisteChave(pObjeto) Then
       Exit Sub
     End If
 
@@ -175,8 +179,7 @@ Friend Class o77CadCP_BN
 
     If Not Me.BuscaChave() Then
     End If
-    ' The UPDATE has no WHERE clause, so these values are written to every row of CP_BN. Inclui
-    ' inserts only into an empty table, so through these two methods the table holds a single row.
+    ' The UPDATE is limited to the row holding the address and notice of pObjeto.
     With pObjeto
       mComando = "UPDATE CP_BN SET "
 
@@ -186,6 +189,7 @@ Friend Class o77CadCP_BN
       mComando = mComando & "ST =$[" & .ST & "],"
       mComando = mComando & "TERM =$[" & .TERM & "],"
       mComando = mComando & "EPN3 =$[" & .EPN3 & "]"
+      mComando = mComando & " WHERE END_IP =$[" & .END_IP & "] AND AVISO =$[" & .AVISO & "]"
 
     End With
 
@@ -219,7 +223,25 @@ Friend Class o77CadCP_BN
     Else
       BuscaChave = True
     End If
+    mDset.Close()
     mDset = Nothing
+  End Function
+
+  Private Function ExisteChave(ByVal pObjeto As o77CP_BN) As Boolean
+    Dim mRs As ADODB.Recordset = Nothing
+    Dim mComando As String = "SELECT * FROM " & Owner & "CP_BN "
+
+    mComando = mComando & " where end_ip = '" & Replace(pObjeto.END_IP, "'", "''") & "'"
+    mComando = mComando & " and aviso = '" & Replace(pObjeto.AVISO, "'", "''") & "'"
+
+    If oSQL.CR_Traduz(mComando, True) Then
+      mRs = mCnx.Execute(oSQL.CR_SQLGerado, , 0)
+    Else
+      Err.Raise(1019, ctObj & "ExisteChave", oSQL.CR_MsgErro & vbNewLine & oSQL.CR_SQLGerado, ctErr)
+    End If
+    ExisteChave = Not mRs.EOF
+    mRs.Close()
+    mRs = Nothing
   End Function
 
   ''' <summary>
