@@ -316,6 +316,7 @@ Friend Class o77CadDispositivo
 		Else
 			BuscaChave = True
 		End If
+		wRst.Close()
 		wRst = Nothing
 		
 	End Function
@@ -350,6 +351,7 @@ Friend Class o77CadDispositivo
 		Else
 			GetNomeDispositivo = wRst.Fields("Denominacao").Value
 		End If
+		wRst.Close()
 		wRst = Nothing
 		
 	End Function
@@ -420,6 +422,7 @@ Friend Class o77CadDispositivo
 				Proximo = wRst.Fields("m").Value + 1
 			End If
 		End If
+		wRst.Close()
 		wRst = Nothing
 		
 	End Function
