@@ -274,6 +274,7 @@ Friend Class o77CadEmpregado
 		End If
 		
 		'Destroi o objeto
+		xDset.Close()
 		xDset = Nothing
 		
 	End Function
