@@ -213,6 +213,7 @@ Class o77CadEmpregador
             lComando &= "CEI =$[" & .CEI & "],"
             lComando &= "RSOCIAL =$[" & .RSOCIAL & "],"
             lComando &= "LOCAL_SERV =$[" & .LOCAL_SERV & "]"
+            lComando &= " WHERE IDENT =$[" & .IDENT & "]"
         End With
 
         Dim lSQL As CRSql80.CRSql
@@ -261,6 +262,7 @@ Class o77CadEmpregador
             BuscaChave = True
         End If
 
+        lDset.Close()
         lDset = Nothing
     End Function
 
@@ -276,7 +278,7 @@ Class o77CadEmpregador
         End If
 
         With pObjeto
-            lComando = "DELETE FROM REPEMPR001"
+            lComando = "DELETE FROM REPEMPR001 WHERE IDENT =$[" & .IDENT & "]"
         End With
 
         Dim lSQL As CRSql80.CRSql
