@@ -138,9 +138,11 @@ Friend Class o77CadHistoricoHorario
             End With
 
             If Not rs.EOF Then
+                rs.Close()
                 VBLibrary.VB6Methods.MsgBox6("Existem informações na tabela RGL_HISTORICO_HORARIO, Histórico não atualizado.", MsgBoxStyle.OkOnly, Nothing)
                 Exit Sub
             End If
+            rs.Close()
         End If
 
         lSQL = "SELECT pfuCodPessoa,pfuDtInicioContrato,pffCodHorario"
@@ -179,6 +181,7 @@ Friend Class o77CadHistoricoHorario
 
         Loop
 
+        rs.Close()
         rs = Nothing
         histo = Nothing
 
@@ -433,6 +436,7 @@ Friend Class o77CadHistoricoHorario
             BuscaChave = True
         End If
 
+        rs.Close()
         rs = Nothing
 
     End Function
@@ -469,6 +473,7 @@ Friend Class o77CadHistoricoHorario
             PesquisaFutura = True
         End If
 
+        rs.Close()
         rs = Nothing
 
     End Function
