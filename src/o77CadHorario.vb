@@ -198,7 +198,7 @@ L_Erro:
         ' decimal part is used. So 12.5 gives "0125", 1234.5 gives "2345", and 50 gives
         ' "0500".
         vPI = Fix(pPerc)
-        vPD = (pPerc - CDbl(vPI)) * 10
+        vPD = (CDec(pPerc) - CDec(vPI)) * 10
         If VB6Methods.Len6(vPI) > 3 Then
             vPI = Right(vPI, 3)
         End If
@@ -358,6 +358,7 @@ L_Erro:
         Else
             BuscaChave = True
         End If
+        vRst.Close()
         vRst = Nothing
     End Function
 
@@ -497,6 +498,7 @@ L_Erro:
                 ProximoCJEF = vRst.Fields("m").Value + 1
             End If
         End If
+        vRst.Close()
         vRst = Nothing
     End Function
 
@@ -527,8 +529,8 @@ L_Erro:
                 .CodigoCJEF = 0 & vRst.Fields("CodigoCJEF").Value
                 .CHDiaria = 0 & vRst.Fields("CHDiaria").Value
                 .Compensatoria = 0 & vRst.Fields("Compensatoria").Value
-                .TipoCiclo = vRst.Fields("TipoCiclo").Value
-                .DiaSemanaInicioCiclo = vRst.Fields("DiaSemanaInicioCiclo").Value
+                .TipoCiclo = 0 & vRst.Fields("TipoCiclo").Value
+                .DiaSemanaInicioCiclo = 0 & vRst.Fields("DiaSemanaInicioCiclo").Value
                 .TurnoUnico = 0 & vRst.Fields("TurnoUnico").Value
                 .IntervPreAssinalado = 0 & vRst.Fields("IntervPreAssinalado").Value
                 .Interjornada = 0 & vRst.Fields("Interjornada").Value
@@ -539,6 +541,8 @@ L_Erro:
                 .MudaFlexFixo = 0 & vRst.Fields("MudaFlexFixo").Value
             End With
         End If
+        vRst.Close()
+        vRst = Nothing
         ' When nothing matches, this returns a new, unfilled o77Horario, never Nothing.
         BuscaHorario = pHorario
     End Function
@@ -645,6 +649,7 @@ L_Erro:
                 vSQL = vSQL & " AND DiaSemana =%" & .DiaSemana
             End With
         End If
+        vRst.Close()
 
         With oSQL
             If .CR_Traduz(vSQL, False) Then _
@@ -819,11 +824,15 @@ L_Erro:
             ' minutes.
             vHora = "0" & pHora & ":" & "00"
             ' 1 - informou 2 caracteres Exemplo: 12
+        ElseIf VB6Methods.Len6(pHora) = 2 Then
+            vHora = pHora & ":" & "00"
         ElseIf VB6Methods.Len6(pHora) < 5 Then
             'informou 3 caracteres Exemplo: 10.2
             If Mid(pHora, 3, 1) = ":" Then
                 ConvHora2Inteiro = 0
                 Exit Function
+            ElseIf Mid(pHora, 2, 1) = ":" Then
+                vHora = "0" & pHora
             Else
                 'informou 2 caracteres minutos Exemplo: 1022
                 vHora = Left(pHora, 2) & ":" & Right(pHora, 2)
@@ -937,6 +946,9 @@ L_Erro:
         Loop
         BuscaCalendario = pCalend
 L_Resume:
+        If Not mDset Is Nothing Then
+            If mDset.State = ADODB.ObjectStateEnum.adStateOpen Then mDset.Close()
+        End If
         mDset = Nothing
         Exit Function
 L_Erro:
