@@ -96,11 +96,12 @@ Friend Class o77CadHorarioNucleo
 		mDset = Nothing
 		mDset = New ADODB.Recordset
 		
-		' The old collection is dropped before the query. If no rows match, it stays Nothing, and
-		' Contador and Item raise until a later load finds rows.
+		' The old collection is dropped before the query. If no rows match, it stays empty, and
+		' Item raises until a later load finds rows.
 		If Not (mHorariosNucleo Is Nothing) Then
 			mHorariosNucleo = Nothing
 		End If
+		mHorariosNucleo = New Collection
 		
 		Err.Clear()
 		
@@ -144,6 +145,9 @@ Friend Class o77CadHorarioNucleo
 L0: 
 		
 		'Libera Objeto da Memoria
+		If Not (mDset Is Nothing) Then
+			If mDset.State <> ADODB.ObjectStateEnum.adStateClosed Then mDset.Close()
+		End If
 		mDset = Nothing
 		
 		Exit Sub
@@ -170,7 +174,7 @@ L1:
 			ConvertePercHE = "0000"
 		Else
 			vInt = CStr(Fix(pPerc))
-			vDec = CStr((pPerc - vInt) * 10)
+			vDec = CStr((CDec(pPerc) - CDec(vInt)) * 10)
 			
 			If Len6(vInt) > 3 Then
 				vInt = Right(vInt, 3)
@@ -276,7 +280,11 @@ L1:
 		ElseIf Len6(pHora) = 1 Then
 			vHora = "0" & pHora & ":00"
 		ElseIf Len6(pHora) < 5 Then
-			If Mid(pHora, 3, 1) <> ":" Then
+			If Len6(pHora) = 2 Then
+				vHora = pHora & ":00"
+			ElseIf Mid(pHora, 2, 1) = ":" Then
+				vHora = "0" & pHora
+			ElseIf Mid(pHora, 3, 1) <> ":" Then
 				vHora = Left(pHora, 2) & ":" & Right(pHora, 2)
 			Else
 				GoTo L0
@@ -328,6 +336,10 @@ L0:
 		
 		If Len6(Trim(vHora)) < 4 Then
 			GoTo L0
+		End If
+		
+		If Mid(vHora, 2, 1) = ":" Then
+			vHora = "0" & vHora
 		End If
 		
 		vHH = CShort(Left(vHora, 2))
