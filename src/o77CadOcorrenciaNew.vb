@@ -151,10 +151,14 @@ Friend Class o77CadOcorrenciaNew
                     End With
                     Salva(mObjeto)
                 End If
+                mVerOcor.Close()
+                mVerOcor = Nothing
             End If
             mDset.MoveNext()
 
         End While
+        mDset.Close()
+        mDset = Nothing
 
     End Sub
     'OK
@@ -602,6 +606,7 @@ Friend Class o77CadOcorrenciaNew
                 sDescrAfast2 = mDset("Descricao").Value
             End If
         End If
+        mDset.Close()
         mDset = Nothing
     End Function
 
@@ -638,6 +643,7 @@ Friend Class o77CadOcorrenciaNew
                 If Proximo < 50 Then Proximo = 50
             End If
         End If
+        mDset.Close()
         mDset = Nothing
     End Function
 
@@ -667,11 +673,12 @@ Friend Class o77CadOcorrenciaNew
             TemOcorrenciaSemRubrica = False
         Else
             If Val(0 & mDset("c").Value) = 0 Then
-                TemOcorrenciaSemRubrica = mDset("c").Value
+                TemOcorrenciaSemRubrica = True
             Else
                 TemOcorrenciaSemRubrica = False
             End If
         End If
+        mDset.Close()
         mDset = Nothing
     End Function
 
@@ -713,6 +720,7 @@ Friend Class o77CadOcorrenciaNew
             mDset.MoveNext()
             VBLibrary.VB6Methods.DoEvents6()
         End While
+        mDset.Close()
         mDset = Nothing
         Return mOcorrencias
     End Function
@@ -766,6 +774,7 @@ Friend Class o77CadOcorrenciaNew
             mDset.MoveNext()
             VBLibrary.VB6Methods.DoEvents6()
         End While
+        mDset.Close()
         mDset = Nothing
         Return mOcorrencias
 
