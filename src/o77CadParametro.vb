@@ -286,6 +286,7 @@ End Sub
     Else
         BuscaChave = True
     End If
+    mDset.Close()
     mDset = Nothing
 End Function
 
