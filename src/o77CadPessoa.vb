@@ -772,6 +772,7 @@ Friend Class o77CadPessoa
         Else
             BuscaChave = True
         End If
+        rs.Close()
         rs = Nothing
 
     End Function
