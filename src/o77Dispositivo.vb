@@ -171,10 +171,10 @@ Class o77Dispositivo
 	
 	Public Property PortaTCP() As String
 		Get
-			PortaTCP = mPortaTCP
+			PortaTCP = CStr(mPortaTCP)
 		End Get
 		Set(ByVal Value As String)
-			mPortaTCP = Value
+			If IsNumeric(Value) Then mPortaTCP = CInt(Value) Else mPortaTCP = 0
 		End Set
 	End Property
 	
