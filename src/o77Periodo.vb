@@ -242,6 +242,10 @@ TrataErro:
 41:     mP2Mes = 1
 42:     mP2Ano = nAno + 1
 43:   End If
+      If mP2DiaFim > CR77Lib.oLib.CR_fUltimoDiaMes(mP2Mes, mP2Ano) Then
+        mP2DiaFim = CR77Lib.oLib.CR_fUltimoDiaMes(mP2Mes, mP2Ano)
+      End If
+      mDataTermino = VBLibrary.VB6Methods.Format6(mP2DiaFim & "/" & mP2Mes & "/" & mP2Ano, "dd/mm/yyyy", FirstDayOfWeek.System, FirstWeekOfYear.System)
 
 44:   mP2NDias = mP2DiaFim
 45: Else
