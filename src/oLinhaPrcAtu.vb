@@ -174,6 +174,10 @@ Erro_Renamed:
                 lCmd.ActiveConnection = HSIS.BDConexao
                 lCmd.CommandText = .CR_SQLGerado
                 lCmd.CommandType = ADODB.CommandTypeEnum.adCmdText
+                If Not mvarDset Is Nothing Then
+                    If (mvarDset.State And ADODB.ObjectStateEnum.adStateOpen) <> 0 Then mvarDset.Close()
+                    mvarDset = Nothing
+                End If
                 mvarDset = lCmd.Execute()
             Else
                 lErro = oErr.CR_ExibeErros(1019, .CR_MsgErro & vbCrLf & .CR_SQLGerado, 16, "Método: MontaSet", 0)
