@@ -568,10 +568,7 @@ Err_Rotina:
 
         rs = HSIS.BDConexao.Execute(lSql)
         If Not rs.EOF Then
-            ' Only tppCodAgrupMatr is tested here, but the value returned comes from
-            ' tppESTipoVinculo. A person whose group code is null gets 0 even if a bond type is
-            ' set.
-            If Not IsDBNull(rs.Fields("tppCodAgrupMatr").Value) Then
+            If Not IsDBNull(rs.Fields("tppESTipoVinculo").Value) Then
                 ' Prefixing "0" turns the value into digit text before it becomes a Short. For
                 ' example, a bond type of 3 becomes "03" and is returned as 3.
                 CR_f77GetNroTipoVinculo = 0 & rs.Fields("tppESTipoVinculo").Value
