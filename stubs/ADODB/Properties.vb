@@ -6,7 +6,7 @@ Namespace ADODB
     ''' The dynamic properties of a Connection. The program reads two of them by number:
     '''   8  - f77InfoSessao drops its first three characters and matches the rest against
     '''        pg_stat_activity.datname, so it is "DB=" followed by the current database;
-    '''   86 - CR77Lib.4 looks in it for "LANGUAGE=US_ENGLISH" (SQL Server only), so it is the
+    '''   86 - CR_f77AbreConexao looks in it for "LANGUAGE=US_ENGLISH" (SQL Server only), so it is the
     '''        ODBC connection string, ADO's "Extended Properties".
     ''' Any other number raises ADO's error 3265.
     ''' </summary>

@@ -49,7 +49,7 @@ Namespace CRErro80
         ''' <summary>
         ''' Shows an error with Abort, Retry and Ignore and answers the button: the program's
         ''' handlers Resume on 4 (Retry), Resume Next on 5 (Ignore) and leave on anything else
-        ''' (e.g. o77CRLib.10 "Case 4 : Resume / Case 5 : Resume Next", L_LIB "If wCodRetorno = 5
+        ''' (e.g. o77CRLib "Case 4 : Resume / Case 5 : Resume Next", L_LIB "If wCodRetorno = 5
         ''' Then Resume Next"). pModo is the icon part of a style (16, or 0 for the error icon).
         ''' </summary>
         Public Function CR_TrataErros(ByVal pNumero As Integer, ByVal pDescricao As String, Optional ByVal pModo As Integer = 0,

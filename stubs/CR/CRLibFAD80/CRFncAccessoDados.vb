@@ -91,7 +91,7 @@ Namespace CRLibFAD80
         ''' the current culture: "1,5" under pt-BR) or cfgValorData (dd/mm/yyyy) of the
         ''' SIS_OPCAO_MODULO row (the one of lowest cfgTipo); "" when the option has no row. True when
         ''' the read ran (with or without a row), False when it failed (see CR_CodErro): the program only tests the value, and its one test of
-        ''' the result (CR77Lib.4 CR_f77GetIDEstacao) reads the value only after True.
+        ''' the result (CR_f77GetIDEstacao) reads the value only after True.
         ''' </summary>
         Public Function CR_fGetOpcaoModulo(ByVal pNroModulo As Short, ByVal pNroOpcao As Short, ByRef pValor As String) As Boolean
             pValor = ""
@@ -126,7 +126,7 @@ Namespace CRLibFAD80
         ''' 2 of the company's branch (PARAMETRO_FILIAL). The value is "" when the parameter has no
         ''' row. True when the read ran, with or without a row; False on a failure (see CR_CodErro):
         ''' the program shows CR_CodErro/CR_MsgErro after False and treats an empty value on its own
-        ''' (CR77Lib.2 CR_f76MontaNomeExterno).
+        ''' (CR_f76MontaNomeExterno).
         ''' </summary>
         Public Function CR_fGetParametrosSistema(ByVal pAbrangencia As Short, ByVal pCodEmpresa As String, ByVal pNroFilial As Short,
                                                  ByVal pNroParametro As Short, ByRef pValor As String) As Boolean
