@@ -503,7 +503,7 @@ Trata_Erro:
         Dim diaProc As TD_DiasProc
         Dim Sql As String
         Dim Prc As Recordset
-        Dim teste As String
+        Dim sCabecalho As String
         Dim CodPessoaOld As Long
         Dim IndicePessoaOld As Short
         Dim CompetenciaOld As Integer
@@ -524,7 +524,7 @@ Trata_Erro:
         ' The header is rebuilt from the whole file, so the competence depends on the punch dates
         ' and not on the header that came in the file.
         saQuivo = remontaAFDheader(sCaminho)
-        teste = saQuivo
+        sCabecalho = saQuivo
 10195:  CompM = CR_f77FormataData(Mid(saQuivo, 205, 8))
         ' The formatted header date must be numeric and contain "/". Otherwise the file is
         ' rejected and the function returns False.
@@ -618,7 +618,7 @@ Trata_Erro:
             ' The first physical line is replaced by the header built in remontaAFDheader. Its
             ' dates come from the punch lines and the file timestamp.
             If i = 1 Then
-                saQuivo = teste
+                saQuivo = sCabecalho
             End If
 10460:      Buff = Strings.Left(saQuivo, 9)
 10465:      If Buff = "000000000" Then
@@ -789,12 +789,12 @@ L5:
         Dim pPos As Short
         Dim iFile As Short = FreeFile6(0)
         Dim cabecalho As String = ""
-        Dim teste As String = ""
+        Dim sLinhaBase As String = ""
         FileOpen6(iFile, sCaminho, OpenMode.Input, OpenAccess.Default, OpenShare.Default, -1)
         linha = FileLineInput6(iFile)
         ' The first line is padded or cut to exactly 232 characters, so trataLinha can overwrite
         ' fixed header positions up to 232.
-        teste = Strings.Left(linha & String6(232, " "), 232)
+        sLinhaBase = Strings.Left(linha & String6(232, " "), 232)
         While Not EOF6(iFile)
             linha = FileLineInput6(iFile)
 
@@ -804,7 +804,7 @@ L5:
                     ' position 10 a "1". fImporta recognises exactly that as the header record.
                     pLinha = "0000000001"
                     pPos = 1
-                    cabecalho = trataLinha(teste, pLinha, pPos)
+                    cabecalho = trataLinha(sLinhaBase, pLinha, pPos)
                     pLinha = Mid(linha, 11, 8)
                     pPos = 205
                     cabecalho = trataLinha(cabecalho, pLinha, pPos)
@@ -821,7 +821,7 @@ L5:
         If cabecalho = "" Then
             pLinha = "0000000001"
             pPos = 1
-            cabecalho = trataLinha(teste, pLinha, pPos)
+            cabecalho = trataLinha(sLinhaBase, pLinha, pPos)
             If Val(Mid(cabecalho, 205, 8)) = 0 Then
                 ' Used when no punch line was found and the header has no date. It takes the first
                 ' 8 characters of the current date and time without "/", which is "ddmmyyyy" under

@@ -2090,7 +2090,7 @@ TrataErro:
     Public Sub AFDAtualizaTR3Web(ByRef oAFDTR3 As o77AFDTR3)
         'inclui registro na web
         '----------------------
-        Dim dSset As ADODB.Recordset
+        Dim dSet As ADODB.Recordset
         Dim tSql As String
         '
         tSql = ""
@@ -2111,7 +2111,7 @@ TrataErro:
         '
         With CR77Lib.oSQL
             If .CR_Traduz(tSql, False) Then
-                dSset = mCnx.Execute(.CR_SQLGerado)
+                dSet = mCnx.Execute(.CR_SQLGerado)
             Else
                 Err.Raise(1019, ctObj & "AFDAtualizaTR3Web", .CR_MsgErro & vbCrLf & .CR_SQLGerado, ctErr)
             End If

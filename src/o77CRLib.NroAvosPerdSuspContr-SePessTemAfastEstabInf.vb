@@ -14,7 +14,7 @@ Partial Friend Class o77CRLib
     ''' the period. It returns 0 when there are none and -1 on any error.
     ''' </summary>
     Function CR_f77NroAvosPerdSuspContr(ByVal pCodPessoa As Integer, ByVal pDataI As String, ByVal pDataF As String) As Short
-        Dim x As String = ""
+        Dim sSql As String = ""
         Dim rs As ADODB.Recordset
         Dim msgErro As Short
         Dim DtInicio As Object = Nothing
@@ -30,14 +30,14 @@ Partial Friend Class o77CRLib
         On Error GoTo ERRO_CR_f77NroAvosPerdSuspContr
 
         'pesquisa os afastamentos do empregado que suspendem o contrato no período
-        x = "SELECT * FROM HIST_AFASTAMENTO, TIPO_AFASTAMENTO WHERE"
-        x = x & " hafCodPessoa=" & pCodPessoa
-        x = x & " AND hafDataInicioAfast <= " & oLib.CR_FormatData(pDataF, CR77LibLogin.ZENTATRA.BDClasse)
-        x = x & " AND hafDataRetorno >=" & oLib.CR_FormatData(pDataI, CR77LibLogin.ZENTATRA.BDClasse)
-        x = x & " AND hafTipoAfastamento = tafTipoAfastamento"
-        x = x & " AND tafIndEstabilidade = 9"
+        sSql = "SELECT * FROM HIST_AFASTAMENTO, TIPO_AFASTAMENTO WHERE"
+        sSql = sSql & " hafCodPessoa=" & pCodPessoa
+        sSql = sSql & " AND hafDataInicioAfast <= " & oLib.CR_FormatData(pDataF, CR77LibLogin.ZENTATRA.BDClasse)
+        sSql = sSql & " AND hafDataRetorno >=" & oLib.CR_FormatData(pDataI, CR77LibLogin.ZENTATRA.BDClasse)
+        sSql = sSql & " AND hafTipoAfastamento = tafTipoAfastamento"
+        sSql = sSql & " AND tafIndEstabilidade = 9"
 
-        rs = CR77LibLogin.ZENTATRA.BDConexao.Execute(x, , 0)
+        rs = CR77LibLogin.ZENTATRA.BDConexao.Execute(sSql, , 0)
 
         If rs.EOF Then
             GoTo FINALIZAR_CR_f77NroAvosPerdSuspContr
@@ -110,7 +110,7 @@ FINALIZAR_CR_f77NroAvosPerdSuspContr:
             rs.Close()
         End If
         rs = Nothing
-        x = ""
+        sSql = ""
 
         Exit Function
 
@@ -377,7 +377,7 @@ ERRO_CR_f77DeterFimPerAqs:
     ''' also give False.
     ''' </summary>
     Function CR_fSePessTemAfastEstabInf(ByVal pCodPessoa As Integer, ByVal pTipoAfastamento As String, ByVal pData As String) As Boolean
-        Dim x As String = ""
+        Dim sSql As String = ""
         Dim rs As ADODB.Recordset
         Dim msgErro As Short
 
@@ -386,15 +386,15 @@ ERRO_CR_f77DeterFimPerAqs:
         CR_fSePessTemAfastEstabInf = False
 
         'pesquisa afastamento do tipo informado vigente na data
-        x = "SELECT * FROM HIST_AFASTAMENTO WHERE"
-        x = x & " hafCodPessoa=" & pCodPessoa
-        x = x & " AND hafDataInicioAfast <= " & oLib.CR_FormatData(pData, CR77LibLogin.ZENTATRA.BDClasse)
+        sSql = "SELECT * FROM HIST_AFASTAMENTO WHERE"
+        sSql = sSql & " hafCodPessoa=" & pCodPessoa
+        sSql = sSql & " AND hafDataInicioAfast <= " & oLib.CR_FormatData(pData, CR77LibLogin.ZENTATRA.BDClasse)
         ' Quotes in the type are doubled so it stays one SQL string literal.
-        x = x & " AND hafTipoAfastamento = '" & VB.Replace(pTipoAfastamento, "'", "''") & "'"
-        x = x & " AND (hafDataRetorno >=" & oLib.CR_FormatData(pData, CR77LibLogin.ZENTATRA.BDClasse)
-        x = x & " OR hafDataRetorno is Null)"
-        x = x & " ORDER BY hafDataInicioAfast DESC"
-        rs = CR77LibLogin.ZENTATRA.BDConexao.Execute(x, , 0)
+        sSql = sSql & " AND hafTipoAfastamento = '" & VB.Replace(pTipoAfastamento, "'", "''") & "'"
+        sSql = sSql & " AND (hafDataRetorno >=" & oLib.CR_FormatData(pData, CR77LibLogin.ZENTATRA.BDClasse)
+        sSql = sSql & " OR hafDataRetorno is Null)"
+        sSql = sSql & " ORDER BY hafDataInicioAfast DESC"
+        rs = CR77LibLogin.ZENTATRA.BDConexao.Execute(sSql, , 0)
 
         If Not rs.EOF Then
             CR_fSePessTemAfastEstabInf = True
@@ -405,7 +405,7 @@ FINALIZAR_CR_fSePessTemAfastEstabInf:
             rs.Close()
         End If
         rs = Nothing
-        x = ""
+        sSql = ""
 
         Exit Function
 
