@@ -54,7 +54,6 @@ Friend Class f77Coleta
     ''' </summary>
     Public Function ValidaHora(ByVal pHora As String) As Boolean
         Dim sHora As String = Trim(pHora)
-        Dim xHora As Boolean = False
 
         If Len6(Trim(sHora)) > 5 Then
             sHora = VB.Left(Trim(pHora), 5)
@@ -78,9 +77,7 @@ Friend Class f77Coleta
             Exit Function
         End If
 
-        xHora = True
-
-        ValidaHora = xHora
+        ValidaHora = True
 
     End Function
 

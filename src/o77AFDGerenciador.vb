@@ -59,7 +59,7 @@ Friend Class o77AFDGerenciador
         End Get
         Set(ByVal value As String)
             '
-            mDataInicio = CStr(value)
+            mDataInicio = value
             '
         End Set
     End Property
@@ -72,7 +72,7 @@ Friend Class o77AFDGerenciador
         End Get
         Set(ByVal value As String)
             '
-            mDataFim = CStr(value)
+            mDataFim = value
             '
         End Set
     End Property

@@ -183,7 +183,7 @@ ERRO_CR_f77NroAvosPerdSuspContr:
             vAjust(i).Ano = Year(DataConv)
             vAjust(i).Mes = Month(DataConv)
             vAjust(i).Dia = Day(DataConv)
-            vAjust(i).Data = Format6(CStr(Format6(Day(DataConv), "0#", 0, 0) & "/" & Format6(Month(DataConv), "0#", 0, 0) & "/" & Year(DataConv)), "dd/mm/yyyy", 0, 0)
+            vAjust(i).Data = Format6(Format6(Day(DataConv), "0#", 0, 0) & "/" & Format6(Month(DataConv), "0#", 0, 0) & "/" & Year(DataConv), "dd/mm/yyyy", 0, 0)
             vAjust(i).status = 1
             If CStr(DataConv) = CStr(DtLimite) Then
                 Exit While
@@ -228,7 +228,7 @@ ERRO_CR_f77NroAvosPerdSuspContr:
                         vAjust(i).Ano = Year(DataConv)
                         vAjust(i).Mes = Month(DataConv)
                         vAjust(i).Dia = Day(DataConv)
-                        vAjust(i).Data = Format6(CStr(Format6(Day(DataConv), "0#", 0, 0) & "/" & Format6(Month(DataConv), "0#", 0, 0) & "/" & Year(DataConv)), "dd/mm/yyyy", 0, 0)
+                        vAjust(i).Data = Format6(Format6(Day(DataConv), "0#", 0, 0) & "/" & Format6(Month(DataConv), "0#", 0, 0) & "/" & Year(DataConv), "dd/mm/yyyy", 0, 0)
                         vAjust(i).status = 2
                         Exit While
                     Else

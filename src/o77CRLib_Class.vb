@@ -14,7 +14,6 @@ Partial Friend Class o77CRLib
 
         Dim Sql As String
         Dim strVersao As String
-        Dim strServADB As String
 
         strVersao = ""
         Sql = "SELECT * FROM SIS_CONTROLE_SERVICO ORDER BY Versao ASC, NroServico ASC"
@@ -29,8 +28,7 @@ Partial Friend Class o77CRLib
             While Not rs.EOF
                 liQtdVers = liQtdVers + 1
                 ReDim Preserve pvtDbVersao(liQtdVers)
-                strServADB = rs.Fields("versao").Value & " - " & rs.Fields("NroServico").Value & " " & VB6Methods.Format6("" & rs.Fields("DataExecucao").Value, "dd/mm/yyyy", 0, 0)
-                pvtDbVersao(liQtdVers) = strServADB
+                pvtDbVersao(liQtdVers) = rs.Fields("versao").Value & " - " & rs.Fields("NroServico").Value & " " & VB6Methods.Format6("" & rs.Fields("DataExecucao").Value, "dd/mm/yyyy", 0, 0)
                 rs.MoveNext()
             End While
             CR_f77CarregaServAtlAdic = True
