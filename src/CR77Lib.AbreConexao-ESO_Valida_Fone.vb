@@ -48,11 +48,11 @@ ControleTentativaAberturaDSN:
                 HSIS.BDDSN = CR_oRegConexao.FonteDados
                 With CR_oRegConexao
                     Select Case HSIS.BDClasse
-                        Case 0
+                        Case HConst.ConstBaseMSAccess
                             HSIS.BDModelo = "MS ACCESS"
-                        Case 1
+                        Case HConst.ConstBaseOracle
                             HSIS.BDModelo = "ORACLE"
-                        Case 2
+                        Case HConst.ConstBaseMSSQLSrv
                             HSIS.BDModelo = "MS SQL SERVER"
                             ' Only SQL Server gets the NOLOCK hint and the read-uncommitted
                             ' prefix; every other engine keeps both as empty strings.
@@ -67,9 +67,9 @@ ControleTentativaAberturaDSN:
                                 MessageBox.Show("Para o correto funcionamento do sistema é necessário ajustar o idioma informado no cadastro da ODBC para 'Inglês' (English).", "Aviso", MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End
                             End If
-                        Case 3
+                        Case HConst.ConstBasePostgreSQL
                             HSIS.BDModelo = "POSTGRES"
-                        Case 4
+                        Case HConst.ConstBaseSAPHana
                             HSIS.BDModelo = "SAP HANA"
                     End Select
                 End With

@@ -46,7 +46,7 @@ Partial Module CR77Lib
             pSQL = pSQL & " SELECT * FROM ESO_S1000_TAB_EMPREGADOR "
             pSQL = pSQL & " WHERE (EXPORTADO = 'S'"
             pSQL = pSQL & " AND NRORECIBO Is Not Null "
-            If HSIS.BDClasse <> 1 Then
+            If HSIS.BDClasse <> HConst.ConstBaseOracle Then
                 pSQL = pSQL & " AND NRORECIBO <> '')"
             Else
                 pSQL = pSQL & ")"
@@ -186,7 +186,7 @@ Err_KIT_PontoWeb_Relatorio_T:
         pSQL = pSQL & " WHERE ESO_CAD_TRABALHADOR.cpfTrab = '" & Replace(pCPF, "'", "''") & "'"
         pSQL = pSQL & " AND ESO_CAD_TRABALHADOR.Exportado = 'S'"
         pSQL = pSQL & " AND ESO_CAD_TRABALHADOR.nrReciboRetorno Is not Null"
-        If HSIS.BDClasse <> 1 Then
+        If HSIS.BDClasse <> HConst.ConstBaseOracle Then
             pSQL = pSQL & " AND ESO_CAD_TRABALHADOR.nrReciboRetorno <> ''"
         End If
 

@@ -213,7 +213,7 @@ End Sub
              End If
              'tratamento para ajuste no formato de data a partir da base de dados, até que seja revisto
              'procedimentos de formato de data e hora futuramente
-             If HSIS.BDClasse = 1 Then
+             If HSIS.BDClasse = HConst.ConstBaseOracle Then
                  .Execute("ALTER SESSION SET NLS_DATE_FORMAT='DD/MM/YYYY'", , -1)
              End If
          End With

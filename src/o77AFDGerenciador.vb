@@ -94,7 +94,7 @@ Friend Class o77AFDGerenciador
             Err.Raise(1002, ctObj & "ACJEFGravaTR3", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "ACJEFGravaTR3", , ctErr)
         End If
         '
@@ -504,7 +504,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "BuscaMarcacoes", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "BuscaMarcacoes", , ctErr)
         End If
         '
@@ -590,7 +590,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "BuscaMarcacoesPendentes", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "BuscaMarcacoesPendentes", , ctErr)
         End If
         '
@@ -679,7 +679,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "BuscaOcorrencias", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "BuscaOcorrencias", , ctErr)
         End If
         '
@@ -760,7 +760,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "BuscaPessoa", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "BuscaPessoa", , ctErr)
         End If
         '
@@ -804,7 +804,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDGravaTR1", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDGravaTR1", , ctErr)
         End If
 
@@ -872,7 +872,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDGravaTR2", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDGravaTR2", , ctErr)
         End If
 
@@ -926,7 +926,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTGravaTR2", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTGravaTR2", , ctErr)
         End If
         '
@@ -1003,7 +1003,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTGravaTR2", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTGravaTR2", , ctErr)
         End If
 
@@ -1040,7 +1040,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTAlteraMarcacaoTR2", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTAlteraMarcacaoTR2", , ctErr)
         End If
 
@@ -1078,7 +1078,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTLimpaTR2", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTLimpaTR2", , ctErr)
         End If
         '
@@ -1118,7 +1118,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTExcluiTR2", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTExcluiTR2", , ctErr)
         End If
         '
@@ -1153,7 +1153,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTLimpaTodo", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTLimpaTodo", , ctErr)
         End If
         '
@@ -1253,7 +1253,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDGravaTR3", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDGravaTR3", , ctErr)
         End If
 
@@ -1313,7 +1313,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDExcluiTR3Web", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDExcluiTR3Web", , ctErr)
         End If
 
@@ -1350,7 +1350,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDGravaTR4", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDGravaTR4", , ctErr)
         End If
 
@@ -1400,7 +1400,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDGravaTR5", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDGravaTR5", , ctErr)
         End If
 
@@ -1452,7 +1452,7 @@ TrataErro:
 			Err.Raise(1002, ctObj & "AFDGravaTR9", , ctErr)
 		End If
 		'
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, ctObj & "AFDGravaTR9", , ctErr)
 		End If
 		
@@ -1504,7 +1504,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "BuscaAFDTR1", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "BuscaAFDTR1", , ctErr)
         End If
 
@@ -1559,7 +1559,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "BuscaAFDTR9", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "BuscaAFDTR9", , ctErr)
         End If
 
@@ -1601,7 +1601,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTBuscaTR2", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTBuscaTR2", , ctErr)
         End If
         '
@@ -1675,7 +1675,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTMotivos", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTMotivos", , ctErr)
         End If
         '
@@ -1735,7 +1735,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTGravaMotivo", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTGravaMotivo", , ctErr)
         End If
 
@@ -1783,7 +1783,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTRemoveMotivo", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTRemoveMotivo", , ctErr)
         End If
         '
@@ -1808,7 +1808,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDTProximoMotivo", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDTProximoMotivo", , ctErr)
         End If
         '
@@ -1861,7 +1861,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "sACJEFGeraTR2", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "sACJEFGeraTR2", , ctErr)
         End If
         '
@@ -1942,7 +1942,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "sACJEFGeraTR3", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "sACJEFGeraTR3", , ctErr)
         End If
         '
@@ -2099,7 +2099,7 @@ TrataErro:
             Err.Raise(1002, ctObj & "AFDAtualizaTR3Web", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "AFDAtualizaTR3Web", , ctErr)
         End If
         '

@@ -240,7 +240,7 @@ TrataErro:
                 If CR77LibLogin.HSIS.CustomID = "CST0227" Then
                     SQL = SQL & " AND Exportado = 'S'"
                     SQL = SQL & " AND nrReciboRetorno Is not Null"
-                    If CR77LibLogin.HSIS.BDClasse <> 1 Then
+                    If CR77LibLogin.HSIS.BDClasse <> HConst.ConstBaseOracle Then
                         SQL = SQL & " AND nrReciboRetorno <> '' "
                     End If
                 End If

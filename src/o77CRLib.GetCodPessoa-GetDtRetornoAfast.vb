@@ -296,7 +296,7 @@ ExecConsulta:
 		
 		' When mvarTipoBanco is 1, a miss is retried once with UPPER(cmpNome), which matches only
 		' if pCodCampo is already upper case; nPrimTentat stops a second loop.
-		If mvarTipoBanco = 1 And Not nPrimTentat Then
+		If mvarTipoBanco = HConst.ConstBaseOracle And Not nPrimTentat Then
 			
 			msfParam = "SELECT cmpDescricao FROM DCN_CAMPO "
 			msfParam = msfParam & " WHERE cmpTabNome = '" & Replace(pTabela, "'", "''") & "' "

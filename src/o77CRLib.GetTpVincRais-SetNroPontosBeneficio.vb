@@ -705,10 +705,10 @@ L_ERRO:
 
         Select Case pBDTipo
 
-            Case 1
+            Case HConst.ConstBaseOracle
                 pCnx.Execute("ALTER SESSION SET NLS_DATE_FORMAT='DD-MM-YYYY'", , -1)
 
-            Case 3
+            Case HConst.ConstBasePostgreSQL
                 pCnx.Execute("SET DateStyle='European'", , -1)
 
         End Select

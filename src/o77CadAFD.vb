@@ -75,7 +75,7 @@ Friend Class o77CadAFD
             Err.Raise(1002, "o77CadAFD:Carrega", Nothing, ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadAFD:Carrega", Nothing, ctErr)
         End If
         '
@@ -142,7 +142,7 @@ Friend Class o77CadAFD
             Err.Raise(1002, "o77CadAFD:Inclui", Nothing, ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadAFD:Inclui", Nothing, ctErr)
         End If
         '
@@ -188,7 +188,7 @@ Friend Class o77CadAFD
             Err.Raise(1002, "o77CadAFD:Edita", Nothing, ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadAFD:Edita", Nothing, ctErr)
         End If
         '
@@ -224,7 +224,7 @@ Friend Class o77CadAFD
             Err.Raise(1002, "o77CadAFD:BuscaChave", Nothing, ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadAFD:BuscaChave", Nothing, ctErr)
         End If
         '
@@ -256,7 +256,7 @@ Friend Class o77CadAFD
             Err.Raise(1002, "o77CadAFD:Exclui", Nothing, ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadAFD:Exclui", Nothing, ctErr)
         End If
         '
@@ -284,7 +284,7 @@ Friend Class o77CadAFD
             Err.Raise(1002, "o77CadAFD:Proximo", Nothing, ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadAFD:Proximo", Nothing, ctErr)
         End If
         '
@@ -338,7 +338,7 @@ Friend Class o77CadAFD
         mDset = Nothing
         ' -1 means BDClasse has not been set yet; every database method checks for it and raises
         ' 1020 until a value is assigned.
-        mTipoBanco = -1
+        mTipoBanco = EBancoSQL.BancoNDefinido
         Class_Initialize_VB6() 'Cria o objeto
     End Sub
     '

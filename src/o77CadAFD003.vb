@@ -67,7 +67,7 @@ Friend Class o77CadAFD003
     End If
     ' mTipoBanco stays -1 until BDClasse is set, so every method raises 1020 before the database
     ' type is given.
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
       Err.Raise(1020, ctObj & "Carrega", , ctErr)
     End If
 
@@ -129,7 +129,7 @@ Friend Class o77CadAFD003
     If mCnx Is Nothing Then
       Err.Raise(1002, ctObj & "Edita", , ctErr)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
       Err.Raise(1020, ctObj & "Edita", , ctErr)
     End If
 
@@ -155,7 +155,7 @@ Friend Class o77CadAFD003
     If mCnx Is Nothing Then
       Err.Raise(1002, ctObj & "BuscaChave", , ctErr)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
       Err.Raise(1020, ctObj & "BuscaChave", , ctErr)
     End If
 
@@ -188,7 +188,7 @@ Friend Class o77CadAFD003
     ' Inicializes private variables
     mCnx = Nothing
     mDset = Nothing
-    mTipoBanco = -1
+    mTipoBanco = EBancoSQL.BancoNDefinido
     Class_Initialize_VB6()
   End Sub
 

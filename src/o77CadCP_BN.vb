@@ -68,7 +68,7 @@ Friend Class o77CadCP_BN
     If mCnx Is Nothing Then
       Err.Raise(1002, ctObj & "Carrega", , ctErr)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
       Err.Raise(1020, ctObj & "Carrega", , ctErr)
     End If
 
@@ -127,7 +127,7 @@ Friend Class o77CadCP_BN
     If mCnx Is Nothing Then
       Err.Raise(1002, ctObj & "Inclui", , ctErr)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
       Err.Raise(1020, ctObj & "Inclui", , ctErr)
     End If
 
@@ -173,7 +173,7 @@ Friend Class o77CadCP_BN
     If mCnx Is Nothing Then
       Err.Raise(1002, ctObj & "Edita", , ctErr)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
       Err.Raise(1020, ctObj & "Edita", , ctErr)
     End If
 
@@ -207,7 +207,7 @@ Friend Class o77CadCP_BN
     If mCnx Is Nothing Then
       Err.Raise(1002, ctObj & "BuscaChave", , ctErr)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
       Err.Raise(1020, ctObj & "BuscaChave", , ctErr)
     End If
 
@@ -255,7 +255,7 @@ Friend Class o77CadCP_BN
     If mCnx Is Nothing Then
       Err.Raise(1002, ctObj & "Exclui", , ctErr)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
       Err.Raise(1020, ctObj & "Exclui", , ctErr)
     End If
 
@@ -287,7 +287,7 @@ Friend Class o77CadCP_BN
     mDset = Nothing
     ' -1 marks the database type as not yet set. BDClasse must be assigned before any method is
     ' called.
-    mTipoBanco = -1
+    mTipoBanco = EBancoSQL.BancoNDefinido
     Class_Initialize_VB6()
   End Sub
 

@@ -95,7 +95,7 @@ Friend Class o77CadCP_NB
 			Err.Raise(1002, "o77CadCP_NB:Carrega", , ctErr)
 		End If
 		'Checa o tipo de  banco
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadCP_NB:Carrega", , ctErr)
 		End If
 		
@@ -167,7 +167,7 @@ Friend Class o77CadCP_NB
 			Err.Raise(1002, "o77CadCP_NB:Inclui", , ctErr)
 		End If
 		'Checa o tipo de  banco
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadCP_NB:Inclui", , ctErr)
 		End If
 		
@@ -216,7 +216,7 @@ Friend Class o77CadCP_NB
 			Err.Raise(1002, "o77CadCP_NB:Edita", , ctErr)
 		End If
 		'Checa o tipo de  banco
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadCP_NB:Edita", , ctErr)
 		End If
 		
@@ -258,7 +258,7 @@ Friend Class o77CadCP_NB
 			Err.Raise(1002, "o77CadCP_NB:BuscaChave", , ctErr)
 		End If
 		'Checa o tipo de  banco
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadCP_NB:BuscaChave", , ctErr)
 		End If
 		
@@ -300,7 +300,7 @@ Friend Class o77CadCP_NB
 			Err.Raise(1002, "o77CadCP_NB:Exclui", , ctErr)
 		End If
 		'Checa o tipo de  banco
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadCP_NB:Exclui", , ctErr)
 		End If
 		

@@ -93,7 +93,7 @@ Friend Class o77CadDispositivo
 		
 		' mTipoBanco starts at -1 in New, so BDClasse must be set before any database call or
 		' error 1020 is raised; a missing BDConexao gives error 1002.
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadDispositivo:Carrega",,  ctErr)
 		End If
 		
@@ -176,7 +176,7 @@ Friend Class o77CadDispositivo
             Err.Raise(1002, "o77CadDispositivo:Inclui",,  ctErr)
 		End If
 		
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadDispositivo:Inclui",, ctErr)
 		End If
 		
@@ -244,7 +244,7 @@ Friend Class o77CadDispositivo
             Err.Raise(1002, "o77CadDispositivo:Edita",,  ctErr)
 		End If
 		
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadDispositivo:Edita",,  ctErr)
 		End If
 		
@@ -298,7 +298,7 @@ Friend Class o77CadDispositivo
             Err.Raise(1002, "o77CadDispositivo:BuscaChave",,  ctErr)
 		End If
 		
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadDispositivo:BuscaChave",,  ctErr)
 		End If
 		
@@ -332,7 +332,7 @@ Friend Class o77CadDispositivo
 			Err.Raise(1002, "o77CadDispositivo:GetNomeDispositivo",,  ctErr)
 		End If
 		
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadDispositivo:GetNomeDispositivo",, ctErr)
 		End If
 		
@@ -366,7 +366,7 @@ Friend Class o77CadDispositivo
             Err.Raise(1002, "o77CadDispositivo:Exclui",,  ctErr)
 		End If
 		
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadDispositivo:Exclui",,  ctErr)
 		End If
 		
@@ -399,7 +399,7 @@ Friend Class o77CadDispositivo
             Err.Raise(1002, "o77CadDispositivo:Proximo",,  ctErr)
 		End If
 		
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadDispositivo:Proximo",,  ctErr)
 		End If
 		
@@ -446,7 +446,7 @@ Friend Class o77CadDispositivo
 		mDescErro = ""
 		mCnx = Nothing
 		mDset = Nothing
-		mTipoBanco = -1
+		mTipoBanco = EBancoSQL.BancoNDefinido
 		Class_Initialize_VB6()
 	End Sub
 	Protected Overrides Sub Finalize()

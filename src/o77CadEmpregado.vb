@@ -95,7 +95,7 @@ Friend Class o77CadEmpregado
 			Err.Raise(1002, "o77CadEmpregado:Carrega", , ctErr)
 		End If
 		'Checa o tipo de  banco
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadEmpregado:Carrega", , ctErr)
 		End If
 		
@@ -166,7 +166,7 @@ Friend Class o77CadEmpregado
 			Err.Raise(1002, "o77CadEmpregado:Inclui", , ctErr)
 		End If
 		'Checa o tipo de  banco
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadEmpregado:Inclui", , ctErr)
 		End If
 		
@@ -209,7 +209,7 @@ Friend Class o77CadEmpregado
 			Err.Raise(1002, "o77CadEmpregado:Edita", , ctErr)
 		End If
 		'Checa o tipo de  banco
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadEmpregado:Edita", , ctErr)
 		End If
 		
@@ -249,7 +249,7 @@ Friend Class o77CadEmpregado
 			Err.Raise(1002, "o77CadEmpregado:BuscaChave", , ctErr)
 		End If
 		'Checa o tipo de  banco
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadEmpregado:BuscaChave", , ctErr)
 		End If
 		
@@ -292,7 +292,7 @@ Friend Class o77CadEmpregado
 			Err.Raise(1002, "o77CadEmpregado:Exclui", , ctErr)
 		End If
 		'Checa o tipo de  banco
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadEmpregado:Exclui", , ctErr)
 		End If
 		

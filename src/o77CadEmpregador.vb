@@ -76,7 +76,7 @@ Class o77CadEmpregador
             Err.Raise(1002, ctObj & "Carrega", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "Carrega", , ctErr)
         End If
 
@@ -146,7 +146,7 @@ Class o77CadEmpregador
             Err.Raise(1002, ctObj & "Inclui", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "Inclui", , ctErr)
         End If
 
@@ -195,7 +195,7 @@ Class o77CadEmpregador
             Err.Raise(1002, ctObj & "Edita", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "Edita", , ctErr)
         End If
 
@@ -239,7 +239,7 @@ Class o77CadEmpregador
             Err.Raise(1002, ctObj & "BuscaChave", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "BuscaChave", , ctErr)
         End If
 
@@ -273,7 +273,7 @@ Class o77CadEmpregador
             Err.Raise(1002, ctObj & "Exclui", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "Exclui", , ctErr)
         End If
 

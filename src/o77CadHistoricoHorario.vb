@@ -55,7 +55,7 @@ Friend Class o77CadHistoricoHorario
             Err.Raise(1002, "o77CadHistoricoHorario:BuscaIntervalo", Nothing, ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadHistoricoHorario:BuscaIntervalo", Nothing, ctErr)
         End If
 
@@ -115,7 +115,7 @@ Friend Class o77CadHistoricoHorario
             Err.Raise(1002, "o77CadHistoricoHorario:CriaHistoricoInicial", Nothing, ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadHistoricoHorario:CriaHistoricoInicial", Nothing, ctErr)
         End If
 
@@ -241,7 +241,7 @@ Friend Class o77CadHistoricoHorario
             Err.Raise(1002, "o77CadHistoricoHorario:Carrega", Nothing, ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadHistoricoHorario:Carrega", Nothing, ctErr)
         End If
 
@@ -315,7 +315,7 @@ Friend Class o77CadHistoricoHorario
             Err.Raise(1002, "o77CadHistoricoHorario:Inclui", Nothing, ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadHistoricoHorario:Inclui", Nothing, ctErr)
         End If
 
@@ -368,7 +368,7 @@ Friend Class o77CadHistoricoHorario
             Err.Raise(1002, "o77CadHistoricoHorario:Edita", Nothing, ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadHistoricoHorario:Edita", Nothing, ctErr)
         End If
 
@@ -414,7 +414,7 @@ Friend Class o77CadHistoricoHorario
             Err.Raise(1002, "o77CadHistoricoHorario:BuscaChave", Nothing, ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadHistoricoHorario:BuscaChave", Nothing, ctErr)
         End If
 
@@ -451,7 +451,7 @@ Friend Class o77CadHistoricoHorario
             Err.Raise(1002, "o77CadHistoricoHorario:PesquisaFutura", Nothing, ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadHistoricoHorario:PesquisaFutura", Nothing, ctErr)
         End If
 
@@ -491,7 +491,7 @@ Friend Class o77CadHistoricoHorario
             Err.Raise(1002, "o77CadHistoricoHorario:Exclui", Nothing, ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, "o77CadHistoricoHorario:Exclui", Nothing, ctErr)
         End If
 

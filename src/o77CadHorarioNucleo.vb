@@ -89,7 +89,7 @@ Friend Class o77CadHorarioNucleo
 			Err.Raise(1002, "o77CadHorarioNucleo:Carrega", , ctErr)
 		End If
 		
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadHorarioNucleo:Carrega", , ctErr)
 		End If
 		
@@ -193,7 +193,7 @@ L1:
 			Err.Raise(1002, "o77CadHorarioNucleo:Inclui", , ctErr)
 		End If
 		
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadHorarioNucleo:Inclui", , ctErr)
 		End If
 		
@@ -230,7 +230,7 @@ L1:
 			Err.Raise(1002, "o77CadHorarioNucleo:Exclui", , ctErr)
 		End If
 		
-		If mTipoBanco = -1 Then
+		If mTipoBanco = EBancoSQL.BancoNDefinido Then
 			Err.Raise(1020, "o77CadHorarioNucleo:Exclui", , ctErr)
 		End If
 		

@@ -39,7 +39,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "Consiste", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "Consiste", , ctErr)
         End If
 
@@ -203,7 +203,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "Carrega", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "Carrega", , ctErr)
         End If
 
@@ -317,7 +317,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "Carrega", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "Carrega", , ctErr)
         End If
 
@@ -394,7 +394,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "Carrega", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "Carrega", , ctErr)
         End If
 
@@ -468,7 +468,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "BuscaOcorrencia", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "BuscaOcorrencia", , ctErr)
         End If
 
@@ -512,7 +512,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "Inclui", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "Inclui", , ctErr)
         End If
 
@@ -577,7 +577,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "BuscaChave", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "BuscaChave", , ctErr)
         End If
 
@@ -618,7 +618,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "Proximo", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "Proximo", , ctErr)
         End If
 
@@ -656,7 +656,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "TemOcorrenciaSemRubrica", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "TemOcorrenciaSemRubrica", , ctErr)
         End If
 
@@ -693,7 +693,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "OcorrenciasAssociadas", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "OcorrenciasAssociadas", , ctErr)
         End If
 
@@ -747,7 +747,7 @@ Friend Class o77CadOcorrenciaNew
             Err.Raise(1002, ctObj & "OcorrenciasRubricas", , ctErr)
         End If
 
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Err.Raise(1020, ctObj & "OcorrenciasRubricas", , ctErr)
         End If
 
@@ -788,7 +788,7 @@ Friend Class o77CadOcorrenciaNew
         mCnx = Nothing
         mDset = Nothing
         ' -1 marks the database type as unset until BDClasse is assigned.
-        mTipoBanco = -1
+        mTipoBanco = EBancoSQL.BancoNDefinido
         sDescrAfast2 = ""
 
         Class_Initialize_VB6()

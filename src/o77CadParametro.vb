@@ -58,7 +58,7 @@ Friend Class o77CadParametro
     If mCnx Is Nothing Then
         Err.Raise(1002, ctObj & "BuscaParametro", , ctErr, vbNullString)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
         Err.Raise(1020, ctObj & "BuscaParametro", , ctErr, vbNullString)
     End If
     Err.Clear()
@@ -119,7 +119,7 @@ End Function
     If mCnx Is Nothing Then
         Err.Raise(1002, ctObj & "Carrega", , ctErr, vbNullString)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
         Err.Raise(1020, ctObj & "Carrega", , ctErr, vbNullString)
     End If
     mDset = Nothing
@@ -177,7 +177,7 @@ End Sub
     If mCnx Is Nothing Then
         Err.Raise(1002, ctObj & "CarregaSind", , ctErr, vbNullString)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
         Err.Raise(1020, ctObj & "CarregaSind", , ctErr, vbNullString)
     End If
     mDset = Nothing
@@ -222,7 +222,7 @@ End Sub
     If mCnx Is Nothing Then
         Err.Raise(1002, ctObj & "Edita", , ctErr, vbNullString)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
         Err.Raise(1020, ctObj & "Edita", , ctErr, vbNullString)
     End If
     If Not BuscaChave(pObjeto.CodEmpresa, pObjeto.Codigo) Then
@@ -268,7 +268,7 @@ End Sub
     If mCnx Is Nothing Then
         Err.Raise(1002, ctObj & "BuscaChave", , ctErr, vbNullString)
     End If
-    If mTipoBanco = -1 Then
+    If mTipoBanco = EBancoSQL.BancoNDefinido Then
         Err.Raise(1020, ctObj & "BuscaChave", , ctErr, vbNullString)
     End If
     mSql = "SELECT * FROM CPA_PARAMETRO"
@@ -310,7 +310,7 @@ End Function
       mDescErro = ""
       mCnx = Nothing
       mDset = Nothing
-      mTipoBanco = -1
+      mTipoBanco = EBancoSQL.BancoNDefinido
       Class_Initialize_VB6()
    End Sub
 

@@ -108,7 +108,7 @@ Friend Class o77CadPessoa
             Call Err.Raise(1002, ctObj & "Carrega", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Call Err.Raise(1020, ctObj & "Carrega", , ctErr)
         End If
         '
@@ -175,7 +175,7 @@ Friend Class o77CadPessoa
             Call Err.Raise(1002, ctObj & "IsVazio", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Call Err.Raise(1020, ctObj & "IsVazio", , ctErr)
         End If
         '
@@ -213,7 +213,7 @@ Friend Class o77CadPessoa
             Call Err.Raise(1002, ctObj & "BuscaPessoa", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Call Err.Raise(1020, ctObj & "BuscaPessoa", , ctErr)
         End If
         '
@@ -292,7 +292,7 @@ Friend Class o77CadPessoa
             Call Err.Raise(1002, ctObj & "BuscaImagem", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Call Err.Raise(1020, ctObj & "BuscaImagem", , ctErr)
         End If
         '
@@ -358,7 +358,7 @@ Friend Class o77CadPessoa
             Call Err.Raise(1002, ctObj & "BuscaMatricula", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Call Err.Raise(1020, ctObj & "BuscaMatricula", , ctErr)
         End If
         '
@@ -425,7 +425,7 @@ Friend Class o77CadPessoa
             Call Err.Raise(1002, ctObj & "BuscaPIS", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Call Err.Raise(1020, ctObj & "BuscaPIS", , ctErr)
         End If
         '
@@ -497,7 +497,7 @@ Friend Class o77CadPessoa
             Call Err.Raise(1002, ctObj & "BuscaCracha", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Call Err.Raise(1020, ctObj & "BuscaCracha", , ctErr)
         End If
         '
@@ -639,7 +639,7 @@ Friend Class o77CadPessoa
             Call Err.Raise(1002, ctObj & "Edita", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Call Err.Raise(1020, ctObj & "Edita", , ctErr)
         End If
         '
@@ -700,7 +700,7 @@ Friend Class o77CadPessoa
             Call Err.Raise(1002, ctObj & "Edita", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Call Err.Raise(1020, ctObj & "Edita", , ctErr)
         End If
         '
@@ -750,7 +750,7 @@ Friend Class o77CadPessoa
             Call Err.Raise(1002, ctObj & "BuscaChave", , ctErr)
         End If
         '
-        If mTipoBanco = -1 Then
+        If mTipoBanco = EBancoSQL.BancoNDefinido Then
             Call Err.Raise(1020, ctObj & "BuscaChave", , ctErr)
         End If
         '
@@ -1023,7 +1023,7 @@ Friend Class o77CadPessoa
         mDescErro = ""
         mCnx = Nothing
         mDset = Nothing
-        mTipoBanco = -1
+        mTipoBanco = EBancoSQL.BancoNDefinido
         Class_Initialize_VB6()
     End Sub
     Public Overloads Sub Dispose() Implements IDisposable.Dispose

@@ -135,7 +135,7 @@ Erro_Renamed:
             Exit Sub
         End If
 
-        If mvarTipoBanco = -1 Then
+        If mvarTipoBanco = EBancoSQL.BancoNDefinido Then
             lErro = oErr.CR_ExibeErros(1020, "", 16, "Método: MontaSetMontaSet_13017", 1)
             mvarRetorno = 2
             Exit Sub

@@ -298,7 +298,7 @@ Namespace VBLibrary
             _grid.BackgroundColor = BackColor
             _grid.DefaultCellStyle.BackColor = BackColor
             _grid.DefaultCellStyle.ForeColor = ForeColor
-            If CInt(_highLight) = 0 Then
+            If _highLight = MSFlexGridLib.HighLightSettings.flexHighlightNever Then
                 _grid.DefaultCellStyle.SelectionBackColor = BackColor
                 _grid.DefaultCellStyle.SelectionForeColor = ForeColor
             Else
