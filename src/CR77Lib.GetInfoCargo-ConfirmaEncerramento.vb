@@ -66,7 +66,7 @@ Fim:
         Filtro = Filtro & " AND REM.tpAmb = " & pgTipoAmbAtualeSocial
         Filtro = Filtro & " AND REM.nrReciboRetorno Is not Null"
         ' The empty-string receipt test is added only when BDClasse is not 1.
-        If HSIS.BDClasse <> 1 Then
+        If HSIS.BDClasse <> HConst.ConstBaseOracle Then
             Filtro = Filtro & " AND REM.nrReciboRetorno <> ''"
         End If
         ' These five equalities join each remuneration to its own receipt rows. Without them the
@@ -139,7 +139,7 @@ Trata_Erro:
         If Dir6(vCaminho, vbDirectory) = "" Then
             ' A missing folder only shows message 552, and the search moves on to the next
             ' location.
-            vRetorno = oErr.CR_Msg(552, 16, vCaminho)
+            vRetorno = oErr.CR_Msg(552, vbCritical, vCaminho)
             GoTo SaltaNomeExterno1
         End If
         'Testa o arquivo completo
@@ -167,7 +167,7 @@ Param2:
         End If
         'Testa o path
         If Dir6(vCaminho, vbDirectory) = "" Then
-            vRetorno = oErr.CR_Msg(552, 16, vCaminho)
+            vRetorno = oErr.CR_Msg(552, vbCritical, vCaminho)
             GoTo SaltaNomeExterno2
         End If
         'Testa o arquivo completo

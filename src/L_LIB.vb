@@ -1418,7 +1418,7 @@ L1:
         wCodRetorno = oErr.CR_TrataErros(Err.Number, ErrorToString, 0, "Sub: sCarregaVetorFolha")
         ' Return code 5 skips only the failing statement. Any other code stops the load, leaving
         ' vFolha with the rows read so far.
-        If wCodRetorno = 5 Then Resume Next
+        If wCodRetorno = CR_RetDesc.Ignorar Then Resume Next
         Resume L0
     End Sub
 
@@ -1447,7 +1447,7 @@ L1:
 
         HSIS.BDConexao.Execute(wSQL, , ADODB.ExecuteOptionEnum.adOptionUnspecified)
 
-        If oRegParam.TipoAbragOcor = 2 Then
+        If oRegParam.TipoAbragOcor = enTipoAbragOcor.enLotDP Then
             ' This seeds from the 'XXX'/'XX' occurrences, joined with no condition to every person
             ' type and every CPA_LOTACAO row, using depara as the union column. For example, 3
             ' such occurrences, 2 person types and 4 lotação rows give 24 rows.
@@ -1475,7 +1475,7 @@ L1:
         If oRegParam.TipoAbragOcor = 0 Then
             wSQL = wSQL & " where SINDICATO <> 'XXX' and TpPessoa = 'XX'"
         Else
-            If oRegParam.TipoAbragOcor = 2 Then
+            If oRegParam.TipoAbragOcor = enTipoAbragOcor.enLotDP Then
                 wSQL = wSQL & " where SINDICATO <> 'XXX' and TpPessoa = 'XX'"
             Else
                 wSQL = wSQL & " where SINDICATO = 'XXX' and TpPessoa <> 'XX'"
@@ -1486,7 +1486,7 @@ L1:
         rsRec1 = HSIS.BDConexao.Execute(wSQL, , ADODB.CommandTypeEnum.adCmdText + ADODB.FieldAttributeEnum.adFldUnspecified)
 
         Do While Not rsRec1.EOF
-            If oRegParam.TipoAbragOcor = 0 Or oRegParam.TipoAbragOcor = 2 Then
+            If oRegParam.TipoAbragOcor = 0 Or oRegParam.TipoAbragOcor = enTipoAbragOcor.enLotDP Then
                 wSQL = "Select * from TIPO_PESSOA"
                 rsRec2 = HSIS.BDConexao.Execute(wSQL, , ADODB.CommandTypeEnum.adCmdText + ADODB.FieldAttributeEnum.adFldUnspecified)
                 Do While Not rsRec2.EOF
@@ -1502,7 +1502,7 @@ L1:
 
                     ' Classes 1 and 2 collect the updates into one ';'-joined text. Every other
                     ' class runs each update at once.
-                    If HSIS.BDClasse = 1 Or HSIS.BDClasse = 2 Then
+                    If HSIS.BDClasse = HConst.ConstBaseOracle Or HSIS.BDClasse = HConst.ConstBaseMSSQLSrv Then
                         wTexto = wTexto & wSQL & ";"
                     Else
                         HSIS.BDConexao.Execute(wSQL, , ADODB.ExecuteOptionEnum.adOptionUnspecified)
@@ -1514,7 +1514,7 @@ L1:
                     ' 14000 characters by up to one statement.
                     If Len6(wTexto) > 14000 Then
                         wIns = ""
-                        If HSIS.BDClasse = 1 Then
+                        If HSIS.BDClasse = HConst.ConstBaseOracle Then
                             ' Class 1 gets the batch wrapped in BEGIN ... END; while class 2 gets
                             ' the bare ';'-separated list.
                             wIns = "BEGIN " & wTexto & " END;"
@@ -1539,7 +1539,7 @@ L1:
                     wSQL = wSQL & " and SINDICATO = '" & rsRec3.Fields("sinCodSindicato").Value & "'"
                     wSQL = wSQL & " and TpPessoa = '" & rsRec1.Fields("TpPessoa").Value & "'"
 
-                    If HSIS.BDClasse = 1 Or HSIS.BDClasse = 2 Then
+                    If HSIS.BDClasse = HConst.ConstBaseOracle Or HSIS.BDClasse = HConst.ConstBaseMSSQLSrv Then
                         wTexto = wTexto & wSQL & ";"
                     Else
                         HSIS.BDConexao.Execute(wSQL, , ADODB.ExecuteOptionEnum.adOptionUnspecified)
@@ -1549,7 +1549,7 @@ L1:
 
                     If Len6(wTexto) > 14000 Then
                         wIns = ""
-                        If HSIS.BDClasse = 1 Then
+                        If HSIS.BDClasse = HConst.ConstBaseOracle Then
                             wIns = "BEGIN " & wTexto & " END;"
                         Else
                             wIns = wTexto
@@ -1566,7 +1566,7 @@ L1:
         ' never reach the database.
         If Len6(wTexto) > 0 Then
             wIns = ""
-            If HSIS.BDClasse = 1 Then
+            If HSIS.BDClasse = HConst.ConstBaseOracle Then
                 wIns = "BEGIN " & wTexto & " END;"
             Else
                 wIns = wTexto
@@ -1591,7 +1591,7 @@ L1:
             wSQL = wSQL & " And Codigo = " & rsRec1.Fields("Codigo").Value
             wSQL = wSQL & " and SINDICATO = '" & rsRec1.Fields("Sindicato").Value & "'"
             wSQL = wSQL & " and TpPessoa = '" & rsRec1.Fields("TpPessoa").Value & "'"
-            If HSIS.BDClasse = 1 Or HSIS.BDClasse = 2 Then
+            If HSIS.BDClasse = HConst.ConstBaseOracle Or HSIS.BDClasse = HConst.ConstBaseMSSQLSrv Then
                 wTexto = wTexto & wSQL & ";"
             Else
                 HSIS.BDConexao.Execute(wSQL, , ADODB.ExecuteOptionEnum.adOptionUnspecified)
@@ -1601,7 +1601,7 @@ L1:
             If Len6(wTexto) > 14000 Then
 
                 wIns = ""
-                If HSIS.BDClasse = 1 Then
+                If HSIS.BDClasse = HConst.ConstBaseOracle Then
                     wIns = "BEGIN " & wTexto & " END;"
                 Else
                     wIns = wTexto
@@ -1613,7 +1613,7 @@ L1:
 
         If Len6(wTexto) > 0 Then
             wIns = ""
-            If HSIS.BDClasse = 1 Then
+            If HSIS.BDClasse = HConst.ConstBaseOracle Then
                 wIns = "BEGIN " & wTexto & " END;"
             Else
                 wIns = wTexto

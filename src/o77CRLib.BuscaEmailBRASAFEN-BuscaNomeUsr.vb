@@ -213,7 +213,7 @@ Trata_Erro:
         Erro = oErr.CR_TrataErros(Err.Number, ErrorToString, 0, "CR_f77BuscaDadosBancarios - Linha: " & Erl())
         ' When CR_TrataErros returns 5, execution continues at the statement after the one that
         ' failed, so later outputs may still be filled.
-        If Erro = 5 Then Resume Next
+        If Erro = CR_RetDesc.Ignorar Then Resume Next
         CR_f77BuscaDadosBancarios = False
         Resume Trata_Fim
 

@@ -61,7 +61,7 @@ Friend Class oTipoAfast
         On Error GoTo Erro_Renamed
 
         If mvarCn Is Nothing Then
-            Dim lErroCnx As Short = oErr.CR_ExibeErros(1002, "", 16, "Método: MontaSet", 1)
+            Dim lErroCnx As Short = oErr.CR_ExibeErros(1002, "", mdErro, "Método: MontaSet", ctSim)
             mvarRetorno = 2
             Exit Sub
         End If
