@@ -1314,12 +1314,12 @@ L0:
     ''' </summary>
     Public Function CR_f77DesformataHora(ByVal pHora As String) As String
         Dim wHora As String
-        Dim wAux, wMes, wAno As String
+        Dim wAux, wHoras, wMinutos As String
 
         wAux = ""
         wHora = Trim(pHora)
-        wMes = ""
-        wAno = ""
+        wHoras = ""
+        wMinutos = ""
         wAux = wHora
         If Len6(pHora) < 5 Then
             If Mid(pHora, 3, 1) <> ":" Then
@@ -1330,10 +1330,10 @@ L0:
         Else
             If Len6(pHora) > 5 Then wHora = Left(pHora, 5)
         End If
-        wMes = Left(wHora, 2)
-        wAno = Right(wHora, 2)
+        wHoras = Left(wHora, 2)
+        wMinutos = Right(wHora, 2)
         ' "0#" keeps each part at two digits.
-        wAux = Format6(wMes, "0#", 0, 0) & Format6(wAno, "0#", 0, 0)
+        wAux = Format6(wHoras, "0#", 0, 0) & Format6(wMinutos, "0#", 0, 0)
         CR_f77DesformataHora = wAux
 L0:
     End Function

@@ -375,7 +375,7 @@ Busca_Faltas_DataInvalida:
 
         Dim rsFic As ADODB.Recordset
         Dim strSQL As String = ""
-        Dim ster As Short
+        Dim erro As Short
         On Error GoTo Erro_Busca_FeriasCompet
 
         strSQL = "SELECT fihDtInicVigencia"
@@ -429,7 +429,7 @@ Erro_Busca_FeriasCompet_Resume:
         rsFic = Nothing
         Exit Function
 Erro_Busca_FeriasCompet: 
-        ster = CR77Lib.oErr.CR_TrataErros(Err.Number, Err.Description, 0, "Busca Férias na Competência")
+        erro = CR77Lib.oErr.CR_TrataErros(Err.Number, Err.Description, 0, "Busca Férias na Competência")
         CR_fBuscaFeriasCompet = False
         Resume Erro_Busca_FeriasCompet_Resume
 

@@ -34,8 +34,8 @@ Friend Class o77CadHorario
     'Pega o TIPO de Banco que esta sendo utilizado
     '==============================================================================
     Public WriteOnly Property BDClasse() As Short
-        Set(ByVal p__TipoBanco As Short)
-            mTipoBanco = p__TipoBanco
+        Set(ByVal pTipoBanco As Short)
+            mTipoBanco = pTipoBanco
         End Set
     End Property
 
@@ -745,7 +745,7 @@ L_Erro:
         Dim vRst As ADODB.Recordset
         Dim vJornada As o77HorarioJornada
         Dim vSQL As String
-        Dim pCiclo1 As Short
+        Dim vCiclo As Short
 
         vSQL = ""
         'Verifica se o set ja foi criado
@@ -759,14 +759,14 @@ L_Erro:
         ' Cycle 0 is read as cycle 1, so a schedule without a cycle number finds its
         ' first-cycle rows.
         If pCiclo = 0 Then
-            pCiclo1 = 1
+            vCiclo = 1
         Else
-            pCiclo1 = pCiclo
+            vCiclo = pCiclo
         End If
         vSQL = "SELECT * FROM CPA_HORARIO_JORNADA"
         vSQL = vSQL & " WHERE CodEmpHorario=$[" & pCodEmpresa & "]"
         vSQL = vSQL & " AND CodHorario = $[" & pCodHorario & "]"
-        vSQL = vSQL & " AND Ciclo =%" & pCiclo1
+        vSQL = vSQL & " AND Ciclo =%" & vCiclo
         vSQL = vSQL & " AND DiaSemana =%" & pDia
 
         With oSQL
