@@ -286,8 +286,7 @@ End Function
  End Function
 
  Public Sub sAbreGravador()
-     Dim retorno As Boolean = fCriaVerificaInic()
-     If Not retorno Then
+     If Not fCriaVerificaInic() Then
          MessageBox.Show("Gravador de tela não está disponível no momento! Contate o suporte.", "Aviso", MessageBoxButtons.OK, MessageBoxIcon.Information)
          Exit Sub
      End If

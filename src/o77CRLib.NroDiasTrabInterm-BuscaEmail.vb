@@ -80,13 +80,13 @@ Partial Friend Class o77CRLib
                     If VB6Methods.Format6(tRs.Fields("hciDataInicio").Value, "yyyy/mm/dd", 0, 0) < VB6Methods.Format6(tPrimeiroDiaDoMes, "yyyy/mm/dd", 0, 0) Then
                         iDiaIni = 1
                     Else
-                        iDiaIni = CInt(VB.Day(tRs.Fields("hciDataInicio").Value))
+                        iDiaIni = VB.Day(tRs.Fields("hciDataInicio").Value)
                     End If
 
                     If VB6Methods.Format6(tRs.Fields("hciDataFinal").Value, "yyyy/mm/dd", 0, 0) > VB6Methods.Format6(tUltimoDiaDoMes, "yyyy/mm/dd", 0, 0) Then
                         iDiaFim = CR77Lib.oLib.CR_fUltimoDiaMes(CShort(VB.DatePart(Microsoft.VisualBasic.DateInterval.Month, CDate(tUltimoDiaDoMes))), CShort(VB.DatePart(Microsoft.VisualBasic.DateInterval.Year, CDate(tUltimoDiaDoMes))))
                     Else
-                        iDiaFim = CInt(VB.Day(tRs.Fields("hciDataFinal").Value))
+                        iDiaFim = VB.Day(tRs.Fields("hciDataFinal").Value)
                     End If
 
                     ' Days are flagged, not added, so overlapping contracts count each day once.
@@ -192,13 +192,13 @@ L1:
                     If VB6Methods.Format6(tRs.Fields("hciDataInicio").Value, "yyyy/mm/dd", 0, 0) < VB6Methods.Format6(tPrimeiroDiaDoMes, "yyyy/mm/dd", 0, 0) Then
                         iDiaIni = 1
                     Else
-                        iDiaIni = CInt(VB.Day(tRs.Fields("hciDataInicio").Value))
+                        iDiaIni = VB.Day(tRs.Fields("hciDataInicio").Value)
                     End If
 
                     If VB6Methods.Format6(tRs.Fields("hciDataFinal").Value, "yyyy/mm/dd", 0, 0) > VB6Methods.Format6(tUltimoDiaDoMes, "yyyy/mm/dd", 0, 0) Then
                         iDiaFim = CR77Lib.oLib.CR_fUltimoDiaMes(CShort(VB.DatePart(Microsoft.VisualBasic.DateInterval.Month, CDate(tUltimoDiaDoMes))), CShort(VB.DatePart(Microsoft.VisualBasic.DateInterval.Year, CDate(tUltimoDiaDoMes))))
                     Else
-                        iDiaFim = CInt(VB.Day(tRs.Fields("hciDataFinal").Value))
+                        iDiaFim = VB.Day(tRs.Fields("hciDataFinal").Value)
                     End If
 
                     For i = iDiaIni To iDiaFim

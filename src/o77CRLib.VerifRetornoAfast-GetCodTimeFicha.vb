@@ -329,15 +329,15 @@ Err_Rotina:
 
                 lResult = lResult & "(Exame Toxicológico nro_" & CStr(lNroControle)
 
-                lResult &= (Space(2) & "Data: ").ToString & rs.Fields("rheDataExame").Value
+                lResult &= Space(2) & "Data: " & rs.Fields("rheDataExame").Value
 
-                lResult &= (Space(2) & "NroExame: ").ToString & rs.Fields("rheNroExame").Value
+                lResult &= Space(2) & "NroExame: " & rs.Fields("rheNroExame").Value
 
-                lResult &= (Space(2) & "CNPJLab: ").ToString & rs.Fields("rheCNPJLab").Value
+                lResult &= Space(2) & "CNPJLab: " & rs.Fields("rheCNPJLab").Value
 
-                lResult &= (Space(2) & "UFCRM: ").ToString & rs.Fields("rheUFCRM").Value
+                lResult &= Space(2) & "UFCRM: " & rs.Fields("rheUFCRM").Value
 
-                lResult &= (Space(2) & "NroCRM: ").ToString & rs.Fields("rheCRM").Value & ")"
+                lResult &= Space(2) & "NroCRM: " & rs.Fields("rheCRM").Value & ")"
 
                 rs.MoveNext()
 
@@ -409,16 +409,16 @@ Err_Rotina:
 
                 lResult = lResult & "(Treinamento NR nro_" & CStr(lNroControle)
 
-                lResult &= (Space(2) & "Denominação: ").ToString & rs.Fields("tnrCodNorRegul").Value & "-" & _
+                lResult &= Space(2) & "Denominação: " & rs.Fields("tnrCodNorRegul").Value & "-" & _
                            rs.Fields("tnrDenominacao").Value
 
-                lResult &= (Space(2) & "Instituição: ").ToString & rs.Fields("tnrEntidade").Value & ", " & _
+                lResult &= Space(2) & "Instituição: " & rs.Fields("tnrEntidade").Value & ", " & _
                            rs.Fields("tnrCidade").Value & ", " & _
                            rs.Fields("tnrEstado").Value
 
-                lResult &= (Space(2) & "Data: ").ToString & rs.Fields("tnrData").Value
+                lResult &= Space(2) & "Data: " & rs.Fields("tnrData").Value
 
-                lResult &= (Space(2) & "Carga Horária: ").ToString & rs.Fields("tnrCargaHoraria").Value & ")"
+                lResult &= Space(2) & "Carga Horária: " & rs.Fields("tnrCargaHoraria").Value & ")"
 
                 rs.MoveNext()
 

@@ -182,11 +182,9 @@ L_Erro:
     End Sub
 
     Public Function ConvertePercHE(ByVal pPerc As Double) As String
-        Dim vPerc As String
         Dim vPI As String
         Dim vPD As String
         ConvertePercHE = ""
-        vPerc = ""
         vPI = ""
         vPD = ""
         ' A zero percentage is returned as "0000" directly, without formatting.
@@ -202,8 +200,7 @@ L_Erro:
         If VB6Methods.Len6(vPI) > 3 Then
             vPI = Right(vPI, 3)
         End If
-        vPerc = VB6Methods.String6(3 - VB6Methods.Len6(vPI), "0") & vPI & Left(vPD, 1)
-        ConvertePercHE = vPerc
+        ConvertePercHE = VB6Methods.String6(3 - VB6Methods.Len6(vPI), "0") & vPI & Left(vPD, 1)
     End Function
 
     'Incluido novo campo Modificava Folga Fixo
