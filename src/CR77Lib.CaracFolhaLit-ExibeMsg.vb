@@ -400,7 +400,6 @@ TrataErro:
                 ' becomes "8012".
                 vVersao = VisualBasic6_Support.App6.Major & VisualBasic6_Support.App6.Minor & VisualBasic6_Support.App6.Revision
 
-                'DC-SER-001
                 CR77LibLogin.HSIS.DadosPrograma = vTam & " - " & vData
 
                 With VP

@@ -3,7 +3,6 @@ Imports VBLibrary.VB6Methods
 
 Partial Class o77CRLib
 
-    'DES54288 - INICIO
     Function CR_fGetSitFuncPessoa(ByVal pCodPessoa As Long) As String
         Dim rs As Recordset
         Dim sSQL As String = ""
@@ -122,7 +121,6 @@ L1:
         Resume L0
 
     End Function
-    'DES54288 - FIM
 
     Function CR_fGetTabSalVigente(ByVal pQual As Short, ByVal pCodGrupo As String, ByRef rCodTabela As String, ByRef rVigencia As String, Optional ByVal pTabVincSind As Short = 0, Optional ByVal pCodSind As String = "") As Boolean
         Dim rs As Recordset
@@ -240,7 +238,6 @@ L1:
 
     End Function
 
-    'DesISS34165 - "CR_fGetTimePessoa"
     Public Function CR_fGetTimePessoa(ByVal pEmp As String, ByVal pCodLot As String, ByRef pCodTime As String, ByRef pDenomTime As String) As Boolean
         ' *----------------------------------------------------------------------------*
         ' *  Return.....: Verdadeiro/Falso                                             *
@@ -257,12 +254,10 @@ L1:
         pCodTime = ""
         pDenomTime = ""
 
-        'DesISS34165
         sSQL = "SELECT * FROM LOTACAO_TIME, PROJETO_TIME"
         sSQL = sSQL & " WHERE ltmCodEmpresa = '" & Replace(pEmp, "'", "''") & "'"
         sSQL = sSQL & " AND ltmCodLotacao = '" & Replace(pCodLot, "'", "''") & "'"
 
-        'DesISS34165
         sSQL = sSQL & " AND ltmCodTime = CodTime"
 
         rs = CR77LibLogin.HSIS.BDConexao.Execute(sSQL)
@@ -272,7 +267,6 @@ L1:
             While Not rs.EOF
                 iQtReg = iQtReg + 1
 
-                'DesISS34165
                 pCodTime = "" & rs.Fields("CodTime").Value
                 pDenomTime = "" & rs.Fields("Denominacao").Value
 
@@ -312,7 +306,6 @@ L1:
 
     End Function
 
-    'DesISS34165
     Public Function CR_fGetTimeValida(ByVal pEmp As String, ByVal pCodLot As String, ByVal pCodTime As String) As Boolean
         ' *----------------------------------------------------------------------------*
         ' *  Return.....: Verdadeiro/Falso                                             *
@@ -326,7 +319,6 @@ L1:
 
         CR_fGetTimeValida = False
 
-        'DesISS34165
         sSQL = "SELECT * FROM LOTACAO_TIME, PROJETO_TIME"
         sSQL = sSQL & " WHERE ltmCodEmpresa = '" & Replace(pEmp, "'", "''") & "'"
         sSQL = sSQL & " AND ltmCodLotacao = '" & Replace(pCodLot, "'", "''") & "'"
@@ -362,7 +354,6 @@ L1:
 
     End Function
 
-    'DesISS7978 - Inicio
     Public Function CR_fGetTipoAfastDenominacao(ByVal pCod As String) As String
         ' *----------------------------------------------------------------------------*
         ' *  Objetivo...: Denominação Tipo de Afastamento                              *
@@ -498,7 +489,6 @@ L1:
         CR_f77GetTipoAfastESocial = ""
         Resume L0
     End Function
-    'DesISS7978 - Fim
 
     Function CR_fGetTipoBenefDepend(ByVal pCodPessoa As Integer, ByVal pNroDep As Short) As String
         ' *----------------------------------------------------------------------------*
@@ -669,7 +659,6 @@ L1:
         rs = Nothing
     End Function
 
-    'DES43810 - TRCT - Inicio
     Function CR_fGetTipoContrClauAsseg(ByVal pCodTipoContr As String) As String
         ' Any failure is skipped, and the result stays at the preset "".
         On Error Resume Next
@@ -698,10 +687,8 @@ L1:
         End If
         rs = Nothing
     End Function
-    'DES43810 - TRCT - Fim
 
     Function CR_fGetTipoEmpresa(ByVal pCodEmp As String) As String
-        'OS31089 - Inicio
         ' *  Parâmetros.: pCodEmp          - Código da Empresa                         *
         ' *  Return.....: Tipo de empresa                                              *
         ' * ---------------------------------------------------------------------------*
@@ -714,8 +701,7 @@ L1:
 
         CR_fGetTipoEmpresa = ""
 
-        'OS31089
-        sSQL = "SELECT * FROM EMPRESA WHERE empCodEmpresa = '" & Replace(pCodEmp, "'", "''") & "'" 'OS34340
+        sSQL = "SELECT * FROM EMPRESA WHERE empCodEmpresa = '" & Replace(pCodEmp, "'", "''") & "'"
 
         rs = CR77LibLogin.HSIS.BDConexao.Execute(sSQL)
 
@@ -746,7 +732,6 @@ L1:
         iErr = CR77Lib.oErr.CR_TrataErros(Err.Number, ErrorToString(), 0, "BuscaTipoEmpresa")
         CR_fGetTipoEmpresa = ""
         Resume L0
-        'OS31089 - Fim
     End Function
 
     Function CR_fGetTipoFolha(ByVal pEmp As String, ByVal pTpFol As String) As Short
@@ -758,7 +743,6 @@ L1:
 
         CR_fGetTipoFolha = 0
 
-        'DesISS50812
         sSQL = "SELECT * FROM TIPOFOLHA WHERE tflCodEmpresa='" & Replace(pEmp, "'", "''") & "'"
         sSQL = sSQL & " AND tflCodFolha='" & Replace(pTpFol, "'", "''") & "'"
 
@@ -778,7 +762,6 @@ L1:
 
     End Function
 
-    'DesISS51020
     Function CR_f77GetTipoRegPrevFolha(ByVal pEmp As String, ByVal pTpFol As String) As Short
         ' Returns the social-security regime of a payroll type, or 0 when there is none.
         Dim rs As Recordset
