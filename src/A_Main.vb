@@ -959,11 +959,11 @@ sai2:
     Private Sub sExecStoredProcedure(ByRef pCon As ADODB.Connection, ByVal pRole As String, ByVal pSenha As String)
 
         Dim oCmd As ADODB.Command = New ADODB.Command
-        Dim prmFone As ADODB.Parameter = New ADODB.Parameter
+        Dim prmRegra As ADODB.Parameter = New ADODB.Parameter
         Dim prmSenha As ADODB.Parameter = New ADODB.Parameter
 
-        prmFone = oCmd.CreateParameter("NomeRegra", ADODB.DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 25)
-        oCmd.Parameters.Append(prmFone)
+        prmRegra = oCmd.CreateParameter("NomeRegra", ADODB.DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 25)
+        oCmd.Parameters.Append(prmRegra)
 
         prmSenha = oCmd.CreateParameter("Senha", ADODB.DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 25)
         oCmd.Parameters.Append(prmSenha)

@@ -268,7 +268,7 @@ PROC_ERR:
 		Dim wSQL As String
 		Dim rs As ADODB.Recordset
 
-		Dim wAtuSituacao As Integer
+		Dim wNrSeq As Integer
 		Dim wDtEvento As Date
 		Dim wHrEvento As String
 
@@ -291,7 +291,7 @@ PROC_ERR:
 			GoTo PROC_EXIT
 		End If
 
-		wAtuSituacao = 1
+		wNrSeq = 1
 		wDtEvento = VBLibrary.VB6Methods.Format6(Today, "dd/mm/yyyy", 0, 0)
 		wHrEvento = VBLibrary.VB6Methods.Format6(TimeOfDay, "hh:mm:ss", 0, 0)
 
@@ -315,7 +315,7 @@ PROC_ERR:
 			wSQL = wSQL & wMesCompet & ", "
 			wSQL = wSQL & CR77Lib.oLib.CR_FormatDataEdit(CStr(wDtEvento), mvarTipoBanco, "") & ", "
 			wSQL = wSQL & "'" & wHrEvento & "', "
-			wSQL = wSQL & wAtuSituacao & ", "
+			wSQL = wSQL & wNrSeq & ", "
 			wSQL = wSQL & "0)"
 
 		Else
@@ -323,7 +323,7 @@ PROC_ERR:
 			wSQL = "UPDATE ESO_CONTRL_GER_EVENTOS"
 			wSQL = wSQL & " SET DtEvento = " & CR77Lib.oLib.CR_FormatDataEdit(CStr(wDtEvento), mvarTipoBanco, "") & ","
 			wSQL = wSQL & " HrEvento = '" & wHrEvento & "',"
-			wSQL = wSQL & " NrSeq = " & wAtuSituacao & ", "
+			wSQL = wSQL & " NrSeq = " & wNrSeq & ", "
 			wSQL = wSQL & " Situacao = 0"
 			wSQL = wSQL & " WHERE CodEmpresa = '" & Replace(mvarCodEmpresa, "'", "''") & "'"
 			wSQL = wSQL & " AND CodEvento = '" & Replace(pCodEvento, "'", "''") & "'"

@@ -160,7 +160,7 @@ CR_f77GetTpProcesso_Error:
 
         Dim rst As ADODB.Recordset
         Dim mSQL As String
-        Dim mMatricula As Integer = 0
+        Dim mNroVinculos As Integer = 0
         Dim mMatriculaAntes As Integer = 0
 
         Dim mRet As Boolean
@@ -198,7 +198,7 @@ CR_f77GetTpProcesso_Error:
                     ' if an older row would have counted.
                     If Not IsDBNull(rst.Fields("Exportado").Value) Then
                         If Not rst.Fields("Exportado").Value = "E" Then
-                            mMatricula = mMatricula + 1
+                            mNroVinculos = mNroVinculos + 1
                         End If
                     End If
 
@@ -209,7 +209,7 @@ CR_f77GetTpProcesso_Error:
             Loop
         End If
 
-        pNroVinculos = mMatricula
+        pNroVinculos = mNroVinculos
 
 CR_f77GetNroVinculos_Fim:
         If Not rst Is Nothing Then

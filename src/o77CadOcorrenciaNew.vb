@@ -57,7 +57,7 @@ Friend Class o77CadOcorrenciaNew
         x = x & " or Codigo >= 600 "
         x = x & " ) sap"
 
-        Dim x9 As Short
+        Dim vCodigo As Short
         With oSQL
             If .CR_Traduz(x, True) Then
                 mDset = mCnx.Execute(.CR_SQLGerado, , 0)
@@ -83,14 +83,14 @@ Friend Class o77CadOcorrenciaNew
             For mCod = vCodNovo To vCodMaior
                 With mObjeto
                     If mCod < 50 Then
-                        x9 = mCod
+                        vCodigo = mCod
                     Else
                         ' Positions from 50 up move into the 600 range, so position 50 becomes 600
                         ' and position 52 becomes 602.
-                        x9 = mCod + 550
+                        vCodigo = mCod + 550
                     End If
-                    .Codigo = x9
-                    .Descricao = mObjeto.GetNomeOcorrPreDefinida(x9)        'Traz o Nome Padrao do Banco de Dados
+                    .Codigo = vCodigo
+                    .Descricao = mObjeto.GetNomeOcorrPreDefinida(vCodigo)        'Traz o Nome Padrao do Banco de Dados
                     .Opcional = 0       'Não é Opcional
                     .Duracao = 0 'Não Tem Duracao
                     .CodRubrica = 0        'Não tem Rubrica Associada
