@@ -14,8 +14,7 @@ Friend Class FixedString
             Return texto
         End Get
         Set(ByVal value As String)
-            Dim TamTexto As Short = mTamanho
-            If (value.Length > TamTexto) Then
+            If (value.Length > mTamanho) Then
                 texto = value.Substring(0, mTamanho)
             Else
                 texto = value.PadRight(mTamanho)

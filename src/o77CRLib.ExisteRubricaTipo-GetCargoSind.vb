@@ -422,9 +422,9 @@ L_1:
         Do
             ' calcula data auxiliar, acrescentando um mês à data de início da validade
             ' enquanto a data auxiliar for menor
-            If CStr(VB6Methods.Format6(CObj(W_DtAux), "yyyy/mm/dd", 0, 0)) <= CStr(VB6Methods.Format6(CObj(pDataFim), "yyyy/mm/dd", 0, 0)) Then
+            If VB6Methods.Format6(CObj(W_DtAux), "yyyy/mm/dd", 0, 0) <= VB6Methods.Format6(CObj(pDataFim), "yyyy/mm/dd", 0, 0) Then
                 W_Meses = W_Meses + 1
-            ElseIf CStr(VB6Methods.Format6(CObj(pDataIni), "yyyy/mm/dd", 0, 0)) > CStr(VB6Methods.Format6(CObj(pDataFim), "yyyy/mm/dd", 0, 0)) Then
+            ElseIf VB6Methods.Format6(CObj(pDataIni), "yyyy/mm/dd", 0, 0) > VB6Methods.Format6(CObj(pDataFim), "yyyy/mm/dd", 0, 0) Then
                 Exit Do
             Else
                 ' The +1 counts both the first and the last day.
