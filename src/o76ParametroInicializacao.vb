@@ -50,7 +50,7 @@ Friend Class o76ParametroInicializacao
         On Error GoTo Erro_Renamed
 
         If mvarCn Is Nothing Then
-            Dim lErroCnx As Short = oErr.CR_ExibeErros(1002, "", 16, "Método: Abre", 1)
+            Dim lErroCnx As Short = oErr.CR_ExibeErros(1002, "", mdErro, "Método: Abre", ctSim)
             mvarRetorno = 2
             Exit Sub
         End If

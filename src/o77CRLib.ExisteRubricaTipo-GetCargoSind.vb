@@ -28,7 +28,6 @@ Partial Friend Class o77CRLib
         Rec = Nothing
     End Function
     '----------------------------------------------------------------------------------------
-    'Adendo nº 130152, 20/09/04
     Public Function CR_fFinVerifFeriado(ByVal pCodCalend As String, ByVal pData As Object) As Boolean
         'só há rotina em fin, o demais programas consideram somente feriados nacionais
         Dim vSql As String

@@ -176,7 +176,7 @@ CR_f77GetTpProcesso_Error:
         mSQL = mSQL & " AND (not nrReciboRetorno is null "
 
         ' The empty-string test on nrReciboRetorno is added only when BDClasse is not 1.
-        If Not CR77LibLogin.HSIS.BDClasse = 1 Then
+        If Not CR77LibLogin.HSIS.BDClasse = HConst.ConstBaseOracle Then
             mSQL += " and nrReciboRetorno <> '')"
         Else
             mSQL += ")"

@@ -248,8 +248,8 @@ Friend Class o77CadOcorrenciaNew
         End If
 
         ' Ordena pelo Sindicato e Colocando primeiro XX (todos os tipos)Em funcao da ordem de classificacao do SORT
-        If HSIS.BDClasse = 1 Then   ' Se for Oracle 
-            If L_LIB.oRegParam.TipoAbragOcor = 0 Or L_LIB.oRegParam.TipoAbragOcor = 2 Then
+        If HSIS.BDClasse = HConst.ConstBaseOracle Then   ' Se for Oracle 
+            If L_LIB.oRegParam.TipoAbragOcor = 0 Or L_LIB.oRegParam.TipoAbragOcor = enTipoAbragOcor.enLotDP Then
                 ' The CASE ranks TpPessoa 'XX' first within each code and union without relying on
                 ' how the database sorts the text.
                 x = x & " ORDER BY Codigo, Sindicato, (case  when TPPESSOA = 'XX' then 0  else 1 end)"
@@ -257,7 +257,7 @@ Friend Class o77CadOcorrenciaNew
                 x = x & " ORDER BY Codigo, TpPessoa desc, Sindicato"
             End If
         Else
-            If L_LIB.oRegParam.TipoAbragOcor = 0 Or L_LIB.oRegParam.TipoAbragOcor = 2 Then
+            If L_LIB.oRegParam.TipoAbragOcor = 0 Or L_LIB.oRegParam.TipoAbragOcor = enTipoAbragOcor.enLotDP Then
                 x = x & " ORDER BY Codigo, Sindicato desc, TpPessoa desc"
             Else
                 x = x & " ORDER BY Codigo, TpPessoa desc, Sindicato desc"
