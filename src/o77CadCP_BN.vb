@@ -131,9 +131,9 @@ Friend Class o77CadCP_BN
       Err.Raise(1020, ctObj & "Inclui", , ctErr)
     End If
 
-    ' BuscaChave tests the whole table and ExisteChave tests the key of pObjeto, so the insert
-    ' runs when no row holds that address and notice.
-    If Me.BuscaChave() AndAlso ExisteChave(pObjeto) Then
+    ' BuscaChave tests the key of pObjeto, so the insert runs when no row holds that address and
+    ' notice.
+    If Me.BuscaChave(pObjeto) Then
       Exit Sub
     End If
 
@@ -177,7 +177,7 @@ Friend Class o77CadCP_BN
       Err.Raise(1020, ctObj & "Edita", , ctErr)
     End If
 
-    If Not Me.BuscaChave() Then
+    If Not Me.BuscaChave(pObjeto) Then
     End If
     ' The UPDATE is limited to the row holding the address and notice of pObjeto.
     With pObjeto
@@ -200,7 +200,7 @@ Friend Class o77CadCP_BN
     End If
   End Sub
 
-  Private Function BuscaChave() As Boolean
+  Private Function BuscaChave(ByVal pObjeto As o77CP_BN) As Boolean
     Dim mDset As ADODB.Recordset
     Dim mComando As String = ""
 
@@ -211,7 +211,7 @@ Friend Class o77CadCP_BN
       Err.Raise(1020, ctObj & "BuscaChave", , ctErr)
     End If
 
-    mComando = "SELECT * FROM CP_BN"
+    mComando = "SELECT * FROM CP_BN WHERE END_IP =$[" & pObjeto.END_IP & "] AND AVISO =$[" & pObjeto.AVISO & "]"
 
     If oSQL.CR_Traduz(mComando, False) Then
       mDset = mCnx.Execute(oSQL.CR_SQLGerado, , 0)
@@ -225,23 +225,6 @@ Friend Class o77CadCP_BN
     End If
     mDset.Close()
     mDset = Nothing
-  End Function
-
-  Private Function ExisteChave(ByVal pObjeto As o77CP_BN) As Boolean
-    Dim mRs As ADODB.Recordset = Nothing
-    Dim mComando As String = "SELECT * FROM " & Owner & "CP_BN "
-
-    mComando = mComando & " where end_ip = '" & Replace(pObjeto.END_IP, "'", "''") & "'"
-    mComando = mComando & " and aviso = '" & Replace(pObjeto.AVISO, "'", "''") & "'"
-
-    If oSQL.CR_Traduz(mComando, True) Then
-      mRs = mCnx.Execute(oSQL.CR_SQLGerado, , 0)
-    Else
-      Err.Raise(1019, ctObj & "ExisteChave", oSQL.CR_MsgErro & vbNewLine & oSQL.CR_SQLGerado, ctErr)
-    End If
-    ExisteChave = Not mRs.EOF
-    mRs.Close()
-    mRs = Nothing
   End Function
 
   ''' <summary>

@@ -1,7 +1,7 @@
 ' Plain stand-in for the Windows command interpreter (cmd), which can't be had here: "cmd /c
-' <program> <arguments> [> or >> <file>]" runs the program and writes its output to the file
-' (">>" appends), or to the console without one, and returns the program's exit code. Words with
-' spaces or backslashes are handed on in double quotes.
+' <program> <arguments> [>> <file>]" runs the program, appends its output to the file (or leaves
+' it on the console without one) and returns the program's exit code. Words with spaces or
+' backslashes are handed on in double quotes.
 
 Imports System.Diagnostics
 Imports System.IO
@@ -14,24 +14,17 @@ Module Cmd
             Return 1
         End If
         Dim palavras As List(Of String) = args.Skip(2).ToList()
-        Dim redirecao As Integer = palavras.FindIndex(Function(p) p = ">" OrElse p = ">>")
-        Dim arquivo As String = Nothing, acrescenta As Boolean = False
+        Dim redirecao As Integer = palavras.IndexOf(">>")
+        Dim arquivo As String = Nothing
         If redirecao >= 0 Then
-            If redirecao = palavras.Count - 1 Then
-                Console.Error.WriteLine("cmd: the redirection names no file.")
-                Return 1
-            End If
             arquivo = palavras(redirecao + 1)
-            acrescenta = palavras(redirecao) = ">>"
             palavras = palavras.Take(redirecao).ToList()
         End If
         Dim programa As New ProcessStartInfo(args(1), String.Join(" ", palavras.Select(Function(p) If(p.Contains(" ") OrElse p.Contains("\"), """" & p & """", p)))) With {
             .UseShellExecute = False, .RedirectStandardOutput = arquivo IsNot Nothing}
         Using processo As Process = Process.Start(programa)
             If arquivo IsNot Nothing Then
-                Using saida As New StreamWriter(arquivo, acrescenta)
-                    saida.Write(processo.StandardOutput.ReadToEnd())
-                End Using
+                File.AppendAllText(arquivo, processo.StandardOutput.ReadToEnd())
             End If
             processo.WaitForExit()
             Return processo.ExitCode
