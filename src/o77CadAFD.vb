@@ -147,7 +147,7 @@ Friend Class o77CadAFD
         End If
         '
         ' ...Inclui não permite regitro sem chave
-        If BuscaChave() Then Exit Sub
+        If BuscaChave(pObjeto.END_IP, pObjeto.INFORM) Then Exit Sub
         '
         strSQL = "INSERT INTO REPAFD001("
         strSQL = strSQL & "END_IP,"
@@ -193,7 +193,7 @@ Friend Class o77CadAFD
         End If
         '
         ' ...Inclui não permite regitro sem chave
-        If Not BuscaChave() Then Exit Sub
+        If Not BuscaChave(pObjeto.END_IP, pObjeto.INFORM) Then Exit Sub
         '
         With pObjeto
             strSQL = "UPDATE REPAFD001 SET "
@@ -203,6 +203,7 @@ Friend Class o77CadAFD
             strSQL = strSQL & "TIPO_REG =$[" & .TIPO_REG & "],"
             strSQL = strSQL & "STATUS =$[" & .STATUS & "],"
             strSQL = strSQL & "INFORM =$[" & .INFORM & "]"
+            strSQL = strSQL & " WHERE END_IP =$[" & .END_IP & "] AND INFORM =$[" & .INFORM & "]"
         End With
         '
         ' executando o Comando
@@ -216,8 +217,8 @@ Friend Class o77CadAFD
         End With
     End Sub
     '
-    Private Function BuscaChave() As Boolean
-        ' True when the SELECT on REPAFD001 returns at least one row; Inclui and Edita decide from
+    Private Function BuscaChave(ByVal pEndIP As String, ByVal pInform As String) As Boolean
+        ' True when REPAFD001 holds a row with this END_IP and INFORM; Inclui and Edita decide from
         ' this whether to run their statement.
         Dim strSQL As String = ""
         If (mCnx Is Nothing ) Then
@@ -228,7 +229,7 @@ Friend Class o77CadAFD
             Err.Raise(1020, "o77CadAFD:BuscaChave", Nothing, ctErr)
         End If
         '
-        strSQL = "SELECT * FROM REPAFD001"
+        strSQL = "SELECT * FROM REPAFD001 WHERE END_IP =$[" & pEndIP & "] AND INFORM =$[" & pInform & "]"
         '
         Dim mDset As ADODB.Recordset
         '
@@ -261,7 +262,7 @@ Friend Class o77CadAFD
         End If
         '
         With pObjeto
-            strSQL = "DELETE FROM REPAFD001"
+            strSQL = "DELETE FROM REPAFD001 WHERE END_IP =$[" & .END_IP & "] AND INFORM =$[" & .INFORM & "]"
         End With
         '
         ' executando o Comando
