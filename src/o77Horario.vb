@@ -32,8 +32,8 @@ Class o77Horario
 	Private mMudaFlexFixo As Short
 	
 	''' <summary>
-	''' Only the string fields are initialised, to empty strings. Every Short option and ValorDSR
-	''' starts at 0.
+	''' Only the string fields are initialised, to empty strings. Every Short option, CHDiaria and
+	''' ValorDSR starts at 0.
 	''' </summary>
 	Public Sub New()
 		
@@ -89,11 +89,11 @@ Class o77Horario
 		End Set
 	End Property
 	
-	Public Property CHDiaria() As Short
+	Public Property CHDiaria() As Double
 		Get
 			CHDiaria = mCHDiaria
 		End Get
-		Set(ByVal Value As Short)
+		Set(ByVal Value As Double)
 			mCHDiaria = Value
 		End Set
 	End Property
