@@ -72,6 +72,7 @@ Module CR77LibTipos
         Dim CadFabricantes As String
         Dim CadDispositivos As String
         Dim CadOcorrPonto As String
+        Dim CadMotivoAFDT As String
         Dim CadDiaPonte As String
         Dim Parametros As String
         Dim LSTMRCIMP As String

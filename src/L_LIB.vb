@@ -538,8 +538,8 @@ L1:
                     End If
                 Case "MOTIVOAFDT"
                     If wAux = 0 Then
-                        A_Priv.CadOcorrPonto = A_Rec(I).Privilegio
-                        If Not CR_f76ChecaUsrPriv(A_Priv.CadOcorrPonto, priVisualização, 1) Then
+                        A_Priv.CadMotivoAFDT = A_Rec(I).Privilegio
+                        If Not CR_f76ChecaUsrPriv(A_Priv.CadMotivoAFDT, priVisualização, 1) Then
                             CType(FMDI, VBLibrary.VB6Form).Controls6("mnuCadOpc", 11).Enabled = False
                         End If
                     End If
