@@ -311,8 +311,8 @@ L1:
     End Function
 
     ''' <summary>
-    ''' Returns the corporate name of the first supplier row, or "" when none exists or an error
-    ''' occurs.
+    ''' Returns the corporate name of the supplier with this provider code, or "" when none exists
+    ''' or an error occurs.
     ''' </summary>
     Public Function f77BuscaTRNFornecedorExternoDenom(ByVal pCodPrestador As String) As String
         ' Retorna o nome do fornecedor baseado em codigo prestador ja que o treinamento já foi realizado e os cursos externos por fornecedor são
@@ -325,10 +325,15 @@ L1:
         sSQL = "SELECT * FROM TRN_FORNECEDOR"
         sSQL = sSQL + " WHERE "
         sSQL = sSQL & " frnCodEmpresa = '" & Replace(P_EmpPrest, "'", "''") & "'"
+        sSQL = sSQL & " AND frnCodPrestador = ?"
 
         Dim rsPrtFrn As ADODB.Recordset
+        Dim cmdPrtFrn As New ADODB.Command
+        cmdPrtFrn.ActiveConnection = HSIS.BDConexao
+        cmdPrtFrn.CommandText = sSQL
+        cmdPrtFrn.Parameters.Append(cmdPrtFrn.CreateParameter("CodPrestador", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(pCodPrestador)), pCodPrestador))
 
-        rsPrtFrn = HSIS.BDConexao.Execute(sSQL)
+        rsPrtFrn = cmdPrtFrn.Execute()
 
         If Not rsPrtFrn.EOF Then
             s77BuscaTRNFornecedorExternoDenom = "" & rsPrtFrn.Fields("frnRazaoSocial").Value
