@@ -198,8 +198,14 @@ CR_f77GetTimePFU_Erro:
         bSql = bSql & " AND IdSecretaria = 1"
         bSql = bSql & " AND pfuCodLotacao = '" & Replace(pCodLotacao, "'", "''") & "'"
         bSql = bSql & " AND mteUltSituacao <> '3'"
+        bSql = bSql & " AND mteCodEmpresa = ? AND mteNroFilial = ?"
 
-        rFunc = CR77LibLogin.HSIS.BDConexao.Execute(bSql, , 0)
+        Dim cmdFunc As New ADODB.Command
+        cmdFunc.ActiveConnection = CR77LibLogin.HSIS.BDConexao
+        cmdFunc.CommandText = bSql
+        cmdFunc.Parameters.Append(cmdFunc.CreateParameter("CodEmpresa", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(pCodEmp)), pCodEmp))
+        cmdFunc.Parameters.Append(cmdFunc.CreateParameter("NroFilial", ADODB.DataTypeEnum.adSmallInt, ADODB.ParameterDirectionEnum.adParamInput, 2, pNroFilial))
+        rFunc = cmdFunc.Execute()
         If rFunc.EOF Then
         Else
             iCont = 0
