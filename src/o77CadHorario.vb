@@ -60,6 +60,7 @@ Friend Class o77CadHorario
 
     Public ReadOnly Property Contador() As Short
         Get
+            If mHorarios Is Nothing Then Return 0
             Return mHorarios.Count
         End Get
     End Property
@@ -135,8 +136,7 @@ Friend Class o77CadHorario
             End If
         End With
         ' When no row matches, mHorarios stays Nothing rather than becoming an empty
-        ' collection. Horarios then returns Nothing, and Contador and Item have no collection
-        ' to read.
+        ' collection. Horarios then returns Nothing and Contador 0.
         If Not mDset.EOF Then
             mHorarios = New Collection
             Do While Not mDset.EOF
