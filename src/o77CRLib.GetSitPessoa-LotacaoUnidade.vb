@@ -46,7 +46,7 @@ Partial Friend Class o77CRLib
                 'Na possibilidade de ter mais que 1 afastamento na competencia, devera trazer o ultimo
                 'periodo, exceto afastamento demissional ou pendente de confirmar exoneração que devera abortar.
                 'Verificar se a situacao e desligado
-                If Not IsDBNull(r77!sitDataFim) AndAlso VB6VariantMethods.DateDiff6("d", r77!sitDataFim, CDate(pDtFim), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) >= 0 AndAlso r77!sitCodSituacao <> "3" Then 'demissional
+                If Not IsDBNull(r77!sitDataFim.Value) AndAlso VB6VariantMethods.DateDiff6("d", r77!sitDataFim, CDate(pDtFim), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) >= 0 AndAlso r77!sitCodSituacao <> "3" Then 'demissional
                     CR_f77GetSitPessoa = "01"
                 Else
                     CR_f77GetSitPessoa = If(VB6Methods.Len6(r77!sitCodSituacao) = "1", "0" & r77!sitCodSituacao, r77!sitCodSituacao)
@@ -54,12 +54,12 @@ Partial Friend Class o77CRLib
 
                 'Para nao misturar os afastamentos, capturaremos a ultima situacao (global)
                 pSitReal = If(VB6Methods.Len6(r77!sitCodSituacao) = "1", "0" & r77!sitCodSituacao, r77!sitCodSituacao)
-                If Not IsDBNull(r77!sitDatainicio) Then
+                If Not IsDBNull(r77!sitDatainicio.Value) Then
                     pDtIniReal = r77!sitDatainicio
                 Else
                     pDtIniReal = ""
                 End If
-                If Not IsDBNull(r77!sitDataFim) Then
+                If Not IsDBNull(r77!sitDataFim.Value) Then
                     pDtFimReal = r77!sitDataFim
                 Else
                     pDtFimReal = ""
@@ -75,12 +75,12 @@ Partial Friend Class o77CRLib
                         pDtIniReal = ""
                         pDtFimReal = ""
                     Else
-                        If Not IsDBNull(rRes!rscInicAvisoPrevio) Then
+                        If Not IsDBNull(rRes!rscInicAvisoPrevio.Value) Then
                             pDtIniReal = rRes!rscInicAvisoPrevio
                         Else
                             pDtIniReal = ""
                         End If
-                        If Not IsDBNull(rRes!rscFimAvisoPrevio) Then
+                        If Not IsDBNull(rRes!rscFimAvisoPrevio.Value) Then
                             pDtFimReal = rRes!rscFimAvisoPrevio
                         Else
                             pDtFimReal = ""
@@ -160,7 +160,7 @@ CR_f77GetTelefMedico_Erro:
         sSql = sSql & " WHERE pfuCodPessoa = " & CStr(pCodPessoa)
         r77 = CR77LibLogin.HSIS.BDConexao.Execute(sSql, , 0)
         If Not r77.EOF Then
-            If Not IsDBNull(r77!pfuCodTime) Then
+            If Not IsDBNull(r77!pfuCodTime.Value) Then
                 CR_f77GetTimePFU = Trim(r77!pfuCodTime)
             End If
         End If
@@ -247,13 +247,13 @@ CR_f77BuscaSecretaria_Erro:
         bSql = bSql & " WHERE pfuCodPessoa = " & CStr(pCodPessoa)
         r77 = CR77LibLogin.HSIS.BDConexao.Execute(bSql, , 0)
         If Not r77.EOF Then
-            If Not IsDBNull(r77!pfuTipoContrato) Then
+            If Not IsDBNull(r77!pfuTipoContrato.Value) Then
                 bSql = "SELECT cadCodTipoContrTRCT FROM TIPCONTR "
                 bSql = bSql & " WHERE cadCodDetAssunto = '" & Replace(CStr(r77!pfuTipoContrato), "'", "''") & "'"
                 r77.Close()
                 r77 = Nothing
                 r77 = CR77LibLogin.HSIS.BDConexao.Execute(bSql, , 0)
-                If IsDBNull(r77!cadCodTipoContrTRCT) Then
+                If IsDBNull(r77!cadCodTipoContrTRCT.Value) Then
                     CR_f77GetTipoContrTRCT = ""
                 Else
                     CR_f77GetTipoContrTRCT = Trim(r77!cadCodTipoContrTRCT)
@@ -292,7 +292,7 @@ CR_f77GetTipoContrTRCT_Erro:
         rHor1 = CR77LibLogin.HSIS.BDConexao.Execute(bSql, , 0)
 
         If Not rHor1.EOF Then
-            If IsDBNull(rHor1!ESTipoIntervalo) Then
+            If IsDBNull(rHor1!ESTipoIntervalo.Value) Then
                 CR_f77GetTipoIntervalo = 0
             Else
                 CR_f77GetTipoIntervalo = rHor1!ESTipoIntervalo
@@ -330,7 +330,7 @@ CR_f77GetTipoIntervalo_Erro:
         rHor1 = CR77LibLogin.HSIS.BDConexao.Execute(bSql, , 0)
 
         If Not rHor1.EOF Then
-            If IsDBNull(rHor1!TipoJornada) Then
+            If IsDBNull(rHor1!TipoJornada.Value) Then
                 CR_f77GetTipoJornada = 0
             Else
                 CR_f77GetTipoJornada = rHor1!TipoJornada
@@ -471,25 +471,25 @@ CR_f77GetUfCrmMedico_Erro:
             'Usuario nao tem acesso - Mensagem ja foi emitida antes
         Else
             'Obter Dados do Usuario
-            If IsDBNull(r77Nome!DataAcessoAtu) Then
+            If IsDBNull(r77Nome!DataAcessoAtu.Value) Then
                 sDtnAcesso = ""
             Else
                 sDtnAcesso = r77Nome!DataAcessoAtu
             End If
 
-            If IsDBNull(r77Nome!HoraAcessoAtu) Then
+            If IsDBNull(r77Nome!HoraAcessoAtu.Value) Then
                 sHraAcesso = ""
             Else
                 sHraAcesso = r77Nome!HoraAcessoAtu
             End If
 
-            If IsDBNull(r77Nome!EstacaoAcessoAtu) Then
+            If IsDBNull(r77Nome!EstacaoAcessoAtu.Value) Then
                 sEstacao = ""
             Else
                 sEstacao = r77Nome!EstacaoAcessoAtu
             End If
 
-            If IsDBNull(r77Nome!TentativasSemSucessoAtu) Then
+            If IsDBNull(r77Nome!TentativasSemSucessoAtu.Value) Then
                 iTenta = 0
             Else
                 iTenta = r77Nome!TentativasSemSucessoAtu
