@@ -1364,19 +1364,19 @@ L0:
 
         pObj.Row = 0
         pObj.Col = 0
-        pObj = "Empresa"
+        pObj.Text = "Empresa"
         pObj.Col = 1
-        pObj = "Folha"
+        pObj.Text = "Folha"
         pObj.Col = 2
-        pObj = "Denominação"
+        pObj.Text = "Denominação"
         pObj.Col = 3
-        pObj = "?"
+        pObj.Text = "?"
         pObj.Col = 4
-        pObj = "Inic. Vig."
+        pObj.Text = "Inic. Vig."
         pObj.Col = 5
-        pObj = "Fim Vig."
+        pObj.Text = "Fim Vig."
         pObj.Col = 6
-        pObj = "Carac."
+        pObj.Text = "Carac."
     End Sub
 
     Public Sub sCarregaVetorFolha(ByRef pFrm As VBLibrary.VB6Form)
@@ -1397,19 +1397,19 @@ L0:
                 wQtd = wQtd + 1
                 ReDim Preserve vFolha(wQtd)
                 CObj(pFrm).grCot.Col = 0
-                vFolha(wQtd).CodEmpresa = CObj(pFrm).grCot
+                vFolha(wQtd).CodEmpresa = CObj(pFrm).grCot.Text
                 CObj(pFrm).grCot.Col = 1
                 ' Dots are removed from the folha code before it is stored.
-                vFolha(wQtd).TipoFolhaSecund = Replace(CObj(pFrm).grCot, ".", "")
+                vFolha(wQtd).TipoFolhaSecund = Replace(CObj(pFrm).grCot.Text, ".", "")
                 CObj(pFrm).grCot.Col = 4
-                vFolha(wQtd).DtInicVigencia = CObj(pFrm).grCot
+                vFolha(wQtd).DtInicVigencia = CObj(pFrm).grCot.Text
                 CObj(pFrm).grCot.Col = 5
-                vFolha(wQtd).DtFimVigencia = CObj(pFrm).grCot
+                vFolha(wQtd).DtFimVigencia = CObj(pFrm).grCot.Text
                 CObj(pFrm).grCot.Col = 6 'Atributos numéricos
                 ' TipoFolha must be filled first, because CR_fCaracFolhaNum takes it. The cell
                 ' read there is column 6, set just above.
                 vFolha(wQtd).TipoFolha = oModObj.CR_fGetTipoFolha(P_EmpTpFolha, Trim(vFolha(wQtd).TipoFolhaSecund))
-                vFolha(wQtd).CaracFolha = CR_fCaracFolhaNum(CObj(pFrm).grCot, vFolha(wQtd).TipoFolha)
+                vFolha(wQtd).CaracFolha = CR_fCaracFolhaNum(CObj(pFrm).grCot.Text, vFolha(wQtd).TipoFolha)
             End If
         Next wI
 L0:
