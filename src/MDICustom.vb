@@ -254,8 +254,9 @@ Final_Ok:
     End Sub
 
     ''' <summary>
-    ''' Ends every other process running this same executable file (as App6.PrevInstance counts
-    ''' them). A process that cannot be read or ended is skipped, as TerminateProcess failed quietly.
+    ''' Ends every other process whose main module is this same executable file. A process that
+    ''' cannot be read or ended is skipped, as TerminateProcess failed quietly. Under Mono the main
+    ''' module of every program is the runtime itself, so there none is found and none is ended.
     ''' </summary>
     Private Sub TerminaInstanciaAnterior()
         Dim oAtual As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess()

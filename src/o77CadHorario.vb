@@ -60,7 +60,6 @@ Friend Class o77CadHorario
 
     Public ReadOnly Property Contador() As Short
         Get
-            If mHorarios Is Nothing Then Return 0
             Return mHorarios.Count
         End Get
     End Property
@@ -85,6 +84,7 @@ Friend Class o77CadHorario
         mDset = Nothing
         mDset = New ADODB.Recordset
         If Not mHorarios Is Nothing Then mHorarios = Nothing
+        mHorarios = New Collection
         Err.Clear()
 
         '===============================================================================
@@ -135,10 +135,8 @@ Friend Class o77CadHorario
                 Err.Raise(1019, ctObj & "Carrega", .CR_MsgErro & vbNewLine & .CR_SQLGerado, ctErr)
             End If
         End With
-        ' When no row matches, mHorarios stays Nothing rather than becoming an empty
-        ' collection. Horarios then returns Nothing and Contador 0.
+        ' When no row matches, the collection stays empty and Contador is 0.
         If Not mDset.EOF Then
-            mHorarios = New Collection
             Do While Not mDset.EOF
                 oHorar = New o77Horario
                 With oHorar
